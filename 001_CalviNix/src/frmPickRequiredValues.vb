@@ -169,7 +169,7 @@ Public Class frmPickRequiredValues
 
         ' One request per geography hierarchy. With none, a single request uses mForPredicate.
         If mqueryOaramsList.Count > 0 Then
-            For Each str In mqueryOaramsList
+            For Each str As String In mqueryOaramsList
                 withQurystr = accessURL & str & stimeQry & "&key=" & mPrefs.APIKey
                 queryStrList.Add(withQurystr)
             Next
@@ -179,7 +179,7 @@ Public Class frmPickRequiredValues
         End If
 
 
-        For Each str In queryStrList
+        For Each str As String In queryStrList
             rtnMsg = mPrefs.parser.DownloadData(Me, str, responseStr, "Required Variables", source)
 
             ' On cancel or an error, the table built so far is returned, which may be empty. The

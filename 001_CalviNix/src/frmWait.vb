@@ -100,6 +100,7 @@ Public Class frmWait
             Try
                 objWebReq.Method = "GET"
                 objWebReq.KeepAlive = False
+                objWebReq.Headers("token") = CType(data, DownloadInputData).vRegKey
                 objResponse = objWebReq.GetResponse()
 
                 ' GetResponse throws for error statuses, so this only catches other non-200

@@ -170,6 +170,8 @@ Public Class jsonResponseReader
         forPredicate = forPredicate & vForPredicate
         Dim geoPredicate As String = forPredicate & insPredicate
         Dim url As String = accessURl & "?get=" & geotitleListSTr & geoPredicate & "&key=" & mPrefs.APIKey
+        ' From here on rGeoTitleList gives the caller back one label per unit.
+        rGeoTitleList.Clear()
 
         Dim vErrorDescription As String = ""
         Dim sContentType As String = ""
@@ -210,6 +212,7 @@ Public Class jsonResponseReader
                     End If
                 Next
                 geoval = geoval & " (" & geoNameStr & ")"
+                rGeoTitleList.Add(geoval)
             End While
 
         End If
@@ -746,7 +749,7 @@ Public Class jsonResponseReader
                     If variableName.Equals(dimension) Then
                         For k = 1 To datastrings.GetUpperBound(1)
                             Dim value As String = datastrings(i, k)
-                            If Not dataHT.ContainsKey(CStr(k - 1)) Then
+                            If Not dataHT.ContainsKey(CStr(k)) Then
                                 ' Non-time values are keyed by record number as text, starting at
                                 ' 1 for the first data row.
                                 dataHT.Add(CStr(k), value)

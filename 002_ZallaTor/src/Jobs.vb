@@ -728,3 +728,15 @@ Public Class jobDownloadStationData
         Return ""
     End Function
 End Class
+''' <summary>
+''' The job that ReadSeries runs: each url's reply goes into the caller's table, keyed by the url,
+''' as jobDownloadLocationData does it.
+''' </summary>
+Public Class jobDownloadData
+    Inherits jobDownloadLocationData
+
+    Public Sub New(ByRef rColl As Hashtable, ByVal workUnits As Integer, ByVal vsJobTitle As String,
+                   ByVal vurlList As List(Of String), ByVal vRegistrationKey As String, ByVal vparser As clsJsonResponseReader)
+        MyBase.New(rColl, workUnits, vsJobTitle, vurlList, "", "the series", vRegistrationKey, vparser)
+    End Sub
+End Class

@@ -86,8 +86,8 @@ Public Class clsJsonResponseReader
         vNumOfObs = seriesInfo.Item("obs")
         vFrequency = seriesInfo.Item("freq")
 
-        ' get number of years by the number of observations from start to END
-        vNumOfYears = Convert.ToDateTime(sEndDate).Year - Convert.ToDateTime(sStartDate).Year
+        ' get number of years from start to END, both counted, so that the windows reach the end
+        vNumOfYears = Convert.ToDateTime(sEndDate).Year - Convert.ToDateTime(sStartDate).Year + 1
         vDatesToGet = CInt(vNumOfYears / mYearsPerQuery)
         vExtra = 0
 
@@ -623,7 +623,7 @@ Public Class clsJsonResponseReader
         Dim sErrorMsg As String = ""
         Dim sContentType As String = ""
         'Get content of URL specifically relevant to dataset
-        Dim stationUrl = "https://www.ncdc.noaa.gov/cdo-web/api/v2/stations/" & vStationId
+        Dim stationUrl = mPrefs.ServerURL & "/stations/" & vStationId
         'Returns a string of the results, converts string to JToken (built in JSON parser), 
         'asks user for token if needed
 
@@ -649,7 +649,7 @@ Public Class clsJsonResponseReader
 
     Public Function ReadDataSetInfo(vDataSetId As String) As Hashtable
         'calls the dataset end point and get information for all datasets
-        Dim vDatasetUrl As String = "https://www.ncdc.noaa.gov/cdo-web/api/v2/datasets/"
+        Dim vDatasetUrl As String = mPrefs.ServerURL & "/datasets/"
 
         Dim sResponse As String = ""
         Dim sErrorMsg As String = ""
@@ -1048,51 +1048,11 @@ Public Class clsJsonResponseReader
     End Function
 
     Public Shared Sub ConvertHT_2_ObjectArray(ByRef attr As Object, seriesAttributeInfo As Hashtable)
-        Dim myCount As Integer = seriesAttributeInfo.Count
-        Dim i As Integer = 0
-
-        ' The result has one row per entry: the key in column 0, the value in column 1, in
-        ' Hashtable enumeration order. An empty table gives zero rows.
-        attr = New Object(myCount - 1, 1) {}
-
-        ' for each series
-        For Each s As DictionaryEntry In seriesAttributeInfo
-
-            attr(i, 0) = s.Key
-            attr(i, 1) = s.Value
-            i += 1
-
-
-        Next
+        clsUtil.ConvertHT_2_ObjectArray(attr, seriesAttributeInfo)
     End Sub
 
-    ''' <summary>
-    ''' ids and vals share an index. A value that is neither numeric nor NA is left at 0.0, the
-    ''' Double default. IsNumeric follows the current culture.
-    ''' </summary>
     Public Shared Sub ConvertHT_2_ObjectArray(ByRef seriesObservationInfo As Dictionary(Of String, String), ByRef vals As Object, ByRef ids As Object)
-        'convert seriesInforamtion. Dictionary of dates w/ Nas to Data array
-        Dim vCount As Integer = 0
-        Dim vNumOfValues As Integer = seriesObservationInfo.Count
-        ids = New String(vNumOfValues - 1) {}
-        'vals as doubles
-        vals = New Double(vNumOfValues - 1) {}
-
-        'move through a list and add whatever information is in seriesInforamtion into 'ids' and then push 'id' into the dataframe
-        For Each row As KeyValuePair(Of String, String) In seriesObservationInfo
-
-            ids(vCount) = row.Key
-
-            'if val is numeric add it to the vals
-            If IsNumeric(row.Value) Then
-                vals(vCount) = CDbl(row.Value)
-
-            ElseIf row.Value.Equals("NA") Then
-                vals(vCount) = Double.NaN
-            End If
-
-            vCount = vCount + 1
-        Next
+        clsUtil.ConvertHT_2_ObjectArray(seriesObservationInfo, vals, ids)
     End Sub
 
 
