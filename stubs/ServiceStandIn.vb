@@ -16,7 +16,7 @@ Public Class ServiceStandIn
     Public ReadOnly BaseURL As String
 
     Public Sub New(ByVal port As Integer)
-        Dim dataDir As String = Path.GetDirectoryName(GetType(ServiceStandIn).Assembly.Location)
+        Dim dataDir As String = Path.GetDirectoryName(New Uri(GetType(ServiceStandIn).Assembly.CodeBase).LocalPath)
         BaseURL = "http://127.0.0.1:" & port
         mCensus = New CensusStandIn(JObject.Parse(File.ReadAllText(Path.Combine(dataDir, "census.json"))), BaseURL & "/census")
         mNoaa = New NoaaStandIn(JObject.Parse(File.ReadAllText(Path.Combine(dataDir, "noaa.json"))))

@@ -52,6 +52,13 @@ Public Class FrmPickGeo
         Me.DialogResult = DialogResult.Cancel
     End Sub
 
+    ''' <summary>
+    ''' Under Mono a form hidden while a later step opened stays disabled when Back shows it again.
+    ''' </summary>
+    Private Sub FrmPickGeo_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Visible Then Enabled = True
+    End Sub
+
     Private Sub FrmPickGeo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = "US Census"
         If mbReloadFrm Then

@@ -34,7 +34,14 @@ Public Class frmMain
         sbDisplayed = True
     End Sub
 
+    ''' <summary>
+    ''' The wizard starts once the window's own modal loop runs, so that closing the window ends it.
+    ''' </summary>
     Private Sub frmMain_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+        BeginInvoke(New MethodInvoker(AddressOf RunWizard))
+    End Sub
+
+    Private Sub RunWizard()
         Dim frmDataset As New frmPickDataset(Me, mPrefs)
         frmDict.Add(frmDataset.Name, frmDataset)
         frmDataset.ShowDialog(Me)

@@ -28,6 +28,13 @@ Public Class frmPickDataset
         Me.DialogResult = DialogResult.Cancel
     End Sub
 
+    ''' <summary>
+    ''' Under Mono a form hidden while a later step opened stays disabled when Back shows it again.
+    ''' </summary>
+    Private Sub frmPickDataset_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Visible Then Enabled = True
+    End Sub
+
     Private Sub frmPickDataset_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.CenterToParent()
         Me.Text = "Census Bureau"

@@ -63,6 +63,14 @@ Public Class frmPickRequiredValues
     End Sub
 
 
+    ''' <summary>
+    ''' Under Mono a form hidden while a later step opened stays disabled when Back shows it again.
+    ''' </summary>
+    Private Sub frmPickRequiredValues_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Visible Then Enabled = True
+    End Sub
+
+
     Private Sub frmPickRequiredValues_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim qstr As String = ""
         Dim inq As String = ""

@@ -32,6 +32,13 @@ Public Class frmPickVariables
         Me.DialogResult = DialogResult.Cancel
     End Sub
 
+    ''' <summary>
+    ''' Under Mono a form hidden while a later step opened stays disabled when Back shows it again.
+    ''' </summary>
+    Private Sub frmPickVariables_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Visible Then Enabled = True
+    End Sub
+
     Private Sub frmPickVariables_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = "US Census"
         SelectedItemsText.Text = "Select Variables:" & vbCrLf & vbCrLf & "DataSet: " & mdsInfo.title

@@ -1,0 +1,155 @@
+Imports System.Net
+Imports System.Net.Sockets
+
+Public Class CensusTests
+
+    Private Shared Function Attributes(attr As Object) As Dictionary(Of String, Object)
+        Dim table As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        For i As Integer = 0 To attr.GetUpperBound(0)
+            table(attr(i, 0)) = attr(i, 1)
+        Next
+        Return table
+    End Function
+
+    <Fact>
+    Public Sub ReadSeriesGivesNAForTheMonthTheServiceLacks()
+        Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing, err As String = ""
+        Assert.True(NewCensus().ReadSeries("resconst___cell_value__CATEGORY_CODE=STARTS__DATA_TYPE_CODE=TOTAL", attr, vals, ids, err))
+        Assert.Equal(12, ids.Length)
+        Assert.Equal("2019M06", ids(5))
+        Assert.True(Double.IsNaN(vals(5)))
+        Assert.Equal(1215.0, vals(4))
+        Assert.Equal(1236.0, vals(11))
+        Assert.Equal("M", Attributes(attr)("freq"))
+    End Sub
+
+    <Fact>
+    Public Sub ReadSeriesAttributesDescribesACountySeries()
+        Dim attr As Object = Nothing, err As String = ""
+        Assert.True(NewCensus().ReadSeriesAttributes("charage___POP__STATE=06__COUNTY=001__AGEGROUP=1", attr, err))
+        Dim table = Attributes(attr)
+        Assert.Equal("Total Population", table("description"))
+        Assert.Equal("06", table("STATE"))
+        Assert.Equal("u", table("freq"))
+        Assert.Equal("2019", table("Dataset Vintage"))
+    End Sub
+
+    <Fact>
+    Public Sub SearchSeriesByAttributesMatchesTheWildCard()
+        Dim err As String = ""
+        Dim found As Hashtable = NewCensus().SearchSeriesByAttributes("resconst___c*", err)
+        Assert.Equal({"resconst___category_code", "resconst___cell_value"}, found.Keys.Cast(Of String).OrderBy(Function(k) k))
+        ' Without a * nothing is searched.
+        Assert.Empty(NewCensus().SearchSeriesByAttributes("resconst___cell_value", err))
+    End Sub
+
+    <Fact>
+    Public Sub KeyDialogStaysOpenOnABlankKey()
+        Dim mgr As CensusDatabaseMgr = NewCensus("")
+        Dim driver As New UiDriver()
+        driver.Step("blank key", Function()
+                                     Dim frm = UiDriver.Shown(Of frmPreferences)()
+                                     If frm Is Nothing Then Return False
+                                     UiDriver.Ctl(Of TextBox)(frm, "ApiKeyTextBox").Text = "   "
+                                     UiDriver.Click(frm, "OKButton")
+                                     Return True
+                                 End Function).
+               Step("its message", AddressOf UiDriver.CloseMessageBox).
+               Step("dialog still open", Function()
+                                             Dim frm = UiDriver.Shown(Of frmPreferences)()
+                                             If frm Is Nothing Then Return False
+                                             Assert.Equal(DialogResult.None, frm.DialogResult)
+                                             UiDriver.Ctl(Of TextBox)(frm, "ApiKeyTextBox").Text = " " & CensusKey & " "
+                                             UiDriver.Click(frm, "OKButton")
+                                             Return True
+                                         End Function)
+        Dim attr As Object = Nothing, err As String = ""
+        Assert.True(mgr.ReadSeriesAttributes("resconst___cell_value__CATEGORY_CODE=STARTS__DATA_TYPE_CODE=TOTAL", attr, err))
+        driver.AssertDone()
+        Assert.Equal(CensusKey, mgr.mPrefs.APIKey)
+    End Sub
+
+    <Fact>
+    Public Sub RefusedKeyPageIsShownInTheHtmlErrorDialog()
+        Dim parser As jsonResponseReader = NewCensus("refused-key").mPrefs.parser
+        Dim err As String = ""
+        Dim reply As String = parser.DownloadData(Nothing, BaseURL() & "/census/data.json?key=refused-key", err)
+        Dim seen As Boolean = False
+        Dim driver As New UiDriver()
+        driver.Step("html error", Function()
+                                      Dim frm = UiDriver.Shown(Of frmHTMLError)()
+                                      If frm Is Nothing Then Return False
+                                      seen = True
+                                      frm.Close()
+                                      Return True
+                                  End Function)
+        Assert.Empty(parser.ParseDataSetsResponse(reply))
+        driver.AssertDone()
+        Assert.True(seen)
+    End Sub
+
+    <Fact>
+    Public Sub RepliesAreAnsweredFromTheCacheOnceTheServiceHasGone()
+        Dim own As StandIn.ServiceStandIn = StartStandIn()
+        Dim parser As jsonResponseReader = NewCensus().mPrefs.parser
+        Dim url As String = own.BaseURL & "/census/data/2019/pep/charage/variables.json?key=" & CensusKey
+        Dim err As String = ""
+        Dim first As String = parser.DownloadData(Nothing, url, err)
+        own.Stop()
+        Assert.Contains("Total Population", first)
+        Assert.Equal(first, parser.DownloadData(Nothing, url, err))
+        Assert.Equal("", err)
+        ' A URL not asked before has no answer now.
+        parser.DownloadData(Nothing, own.BaseURL & "/census/data.json?key=" & CensusKey, err)
+        Assert.NotEqual("", err)
+    End Sub
+
+    <Fact>
+    Public Sub WaitDialogCancelEndsADownloadThatHangs()
+        Dim silent As New TcpListener(IPAddress.Loopback, 0)
+        silent.Start()
+        Try
+            Dim driver As New UiDriver()
+            driver.Step("cancel", Function()
+                                      Dim frm = UiDriver.Shown(Of frmWait)()
+                                      If frm Is Nothing Then Return False
+                                      UiDriver.Click(frm, "cmdCancel")
+                                      Return True
+                                  End Function)
+            Dim err As String = ""
+            Dim url As String = "http://127.0.0.1:" & CType(silent.LocalEndpoint, IPEndPoint).Port & "/data.json"
+            Assert.Equal("User cancelled", NewCensus().mPrefs.parser.DownloadData(Nothing, url, err))
+            driver.AssertDone()
+            Assert.Equal("User cancelled", err)
+        Finally
+            silent.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GeoSettingsGiveTheNameFieldsOfADataset()
+        Dim config As Hashtable = ReadJsonGeoConfig()
+        Dim dsObj As dsGeoObject = config("pep/charage")
+        Assert.Equal("GEONAME", dsObj.geoInfoHT("Default"))
+        Assert.Equal("county", dsObj.geoAttrs.Single().name)
+        Assert.Equal("CTYNAME", dsObj.geoAttrs.Single().useName)
+    End Sub
+
+    <Fact>
+    Public Sub DataResponseKeepsEveryRecord()
+        Dim parser As jsonResponseReader = NewCensus().mPrefs.parser
+        Dim data As SortedList = parser.ParseDataResponse("[[""POP"",""state""],[""5"",""06""],[""6"",""41""],[""7"",""53""]]", "POP", False)
+        Assert.Equal({"5", "6", "7"}, data.Values.Cast(Of String))
+    End Sub
+
+    <Fact>
+    Public Sub SeriesIdsWithAWildCardAreRefused()
+        Dim parser As jsonResponseReader = NewCensus().mPrefs.parser
+        Dim err As String = ""
+        Assert.Null(parser.BuildParamsListForObject("res*___cell_value", "", "", "", err))
+        Assert.Contains("Dataset", err)
+        Assert.Null(parser.BuildParamsListForObject("resconst___cell_value__CATEGORY_CODE=*", "", "", "", err))
+        Assert.Contains("required", err)
+    End Sub
+
+End Class
