@@ -87,13 +87,14 @@ Public Class UiDriver
     End Sub
 
     ''' <summary>
-    ''' Closing every form ends every modal loop, so the call under test returns.
+    ''' Closing every form ends every modal loop, so the call under test returns; frmMain closes itself
+    ''' once its steps have closed.
     ''' </summary>
     Private Sub Fail(reason As String)
         mTimer.Stop()
         If Failure Is Nothing Then Failure = reason
         For Each frm As Form In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
-            frm.Close()
+            If Not TypeOf frm Is frmMain Then frm.Close()
         Next
     End Sub
 

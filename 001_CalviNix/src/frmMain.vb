@@ -45,7 +45,9 @@ Public Class frmMain
         Dim frmDataset As New frmPickDataset(Me, mPrefs)
         frmDict.Add(frmDataset.Name, frmDataset)
         frmDataset.ShowDialog(Me)
-        ' Every step has closed: the series picked, if any, are in mSeriesIds.
+        ' Every step has closed: the series picked, if any, are in mSeriesIds. Under Mono a step that
+        ' ends hidden leaves this window disabled, and a disabled window ignores Close.
+        Me.Enabled = True
         Me.Close()
     End Sub
 
