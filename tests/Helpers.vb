@@ -137,7 +137,8 @@ Public Class UiDriver
     ''' </summary>
     Public Shared Sub Tick(list As CheckedListBox, ParamArray starts() As String)
         For i As Integer = 0 To list.Items.Count - 1
-            If starts.Any(Function(s) list.Items(i).ToString().StartsWith(s)) Then list.SetItemChecked(i, True)
+            Dim text As String = list.Items(i).ToString()
+            If starts.Any(Function(s) text.StartsWith(s)) Then list.SetItemChecked(i, True)
         Next
     End Sub
 End Class

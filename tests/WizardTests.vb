@@ -11,6 +11,23 @@ Public Class WizardTests
         Return frm
     End Function
 
+    Private Shared Function PickVariable(name As String) As Func(Of Boolean)
+        Return Function()
+                   Dim frm = StepWithList(Of frmPickVariables)("VariablesCLB")
+                   If frm Is Nothing Then Return False
+                   UiDriver.Tick(UiDriver.Ctl(Of CheckedListBox)(frm, "VariablesCLB"), name)
+                   UiDriver.Click(frm, "cmdNext")
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Function FinishSeries() As Boolean
+        Dim frm = StepWithList(Of frmPickSeries)("SeriesCLB")
+        If frm Is Nothing Then Return False
+        UiDriver.Click(frm, "cmdNext")
+        Return True
+    End Function
+
     Private Shared Function ReadValues(mgr As CensusDatabaseMgr, id As String) As Object
         Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing, err As String = ""
         Assert.True(mgr.ReadSeries(id, attr, vals, ids, err))
@@ -49,13 +66,7 @@ Public Class WizardTests
                                     UiDriver.Click(frm, "btnNext")
                                     Return True
                                 End Function).
-               Step("variables", Function()
-                                     Dim frm = StepWithList(Of frmPickVariables)("VariablesCLB")
-                                     If frm Is Nothing Then Return False
-                                     UiDriver.Tick(UiDriver.Ctl(Of CheckedListBox)(frm, "VariablesCLB"), "cell_value")
-                                     UiDriver.Click(frm, "cmdNext")
-                                     Return True
-                                 End Function).
+               Step("variables", PickVariable("cell_value")).
                Step("first required values", Function()
                                                  firstValues = StepWithList(Of frmPickRequiredValues)("RequiredOptionsCLB")
                                                  If firstValues Is Nothing Then Return False
@@ -70,12 +81,7 @@ Public Class WizardTests
                                                   UiDriver.Click(frm, "cmdNext")
                                                   Return True
                                               End Function).
-               Step("series", Function()
-                                  Dim frm = StepWithList(Of frmPickSeries)("SeriesCLB")
-                                  If frm Is Nothing Then Return False
-                                  UiDriver.Click(frm, "cmdNext")
-                                  Return True
-                              End Function)
+               Step("series", AddressOf FinishSeries)
         Dim ids() As String = mgr.BrowseSeries()
         driver.AssertDone()
         Dim id As String = ids.Single()
@@ -104,13 +110,7 @@ Public Class WizardTests
                                     UiDriver.Click(frm, "btnNext")
                                     Return True
                                 End Function).
-               Step("variables", Function()
-                                     Dim frm = StepWithList(Of frmPickVariables)("VariablesCLB")
-                                     If frm Is Nothing Then Return False
-                                     UiDriver.Tick(UiDriver.Ctl(Of CheckedListBox)(frm, "VariablesCLB"), "POP")
-                                     UiDriver.Click(frm, "cmdNext")
-                                     Return True
-                                 End Function).
+               Step("variables", PickVariable("POP")).
                Step("geography level", Function()
                                            states = UiDriver.Shown(Of FrmPickGeo)()
                                            If states Is Nothing Then Return False
@@ -155,12 +155,7 @@ Public Class WizardTests
                                       UiDriver.Click(frm, "cmdNext")
                                       Return True
                                   End Function).
-               Step("series", Function()
-                                  Dim frm = StepWithList(Of frmPickSeries)("SeriesCLB")
-                                  If frm Is Nothing Then Return False
-                                  UiDriver.Click(frm, "cmdNext")
-                                  Return True
-                              End Function)
+               Step("series", AddressOf FinishSeries)
         Dim ids() As String = mgr.BrowseSeries()
         driver.AssertDone()
         Assert.Equal({"charage___POP__STATE=06__COUNTY=001__AGEGROUP=1", "charage___POP__STATE=41__COUNTY=001__AGEGROUP=1"}, ids.OrderBy(Function(i) i))
