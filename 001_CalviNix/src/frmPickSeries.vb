@@ -57,13 +57,23 @@ Public Class frmPickSeries
     Private Sub frmPickSeries_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = "US Census"
         SelectedItemsText.Text = "Select Series:" & vbCrLf & vbCrLf & "DataSet: " & mdsInfo.title
-        If mbReload Then
-            mbReload = False
-            SeriesCLB.Items.Clear()
-            For Each id As String In BuildSeriesIds()
-                SeriesCLB.Items.Add(id, True)
-            Next
+    End Sub
+
+    ''' <summary>
+    ''' The ids are built each time the step shows, since the values picked in the steps before may
+    ''' have changed; shown again (mbReload False), it keeps the ticks taken off.
+    ''' </summary>
+    Private Sub frmPickSeries_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
+        If Not Visible Then Return
+        Dim unticked As New List(Of String)
+        If Not mbReload Then
+            unticked = SeriesCLB.Items.Cast(Of String).Except(SeriesCLB.CheckedItems.Cast(Of String)).ToList()
         End If
+        mbReload = False
+        SeriesCLB.Items.Clear()
+        For Each id As String In BuildSeriesIds()
+            SeriesCLB.Items.Add(id, Not unticked.Contains(id))
+        Next
         UpdateLabel()
     End Sub
 
