@@ -3,14 +3,6 @@ Imports System.Net.Sockets
 
 Public Class CensusTests
 
-    Private Shared Function Attributes(attr As Object) As Dictionary(Of String, Object)
-        Dim table As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-        For i As Integer = 0 To attr.GetUpperBound(0)
-            table(attr(i, 0)) = attr(i, 1)
-        Next
-        Return table
-    End Function
-
     <Fact>
     Public Sub ReadSeriesGivesNAForTheMonthTheServiceLacks()
         Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing, err As String = ""

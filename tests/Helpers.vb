@@ -34,6 +34,17 @@ Public Module Services
         Return mgr
     End Function
 
+    ''' <summary>
+    ''' The name = value rows of a COM-style attributes array, by name.
+    ''' </summary>
+    Public Function Attributes(attr As Object) As Dictionary(Of String, Object)
+        Dim table As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+        For i As Integer = 0 To attr.GetUpperBound(0)
+            table(attr(i, 0)) = attr(i, 1)
+        Next
+        Return table
+    End Function
+
     Public Function NewNoaa() As NOAADatabaseMgr
         Dim mgr As New NOAADatabaseMgr()
         mgr.mPrefs.ServerURL = BaseURL() & "/noaa"

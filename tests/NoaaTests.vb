@@ -4,14 +4,6 @@ Imports System.Net.Sockets
 Public Class NoaaTests
     Private Const DailyId As String = "GHCND:USW00023174.TMAX.GHCND.FIPS:06.20120101.20141231"
 
-    Private Shared Function Attributes(attr As Object) As Dictionary(Of String, Object)
-        Dim table As New Dictionary(Of String, Object)
-        For i As Integer = 0 To attr.GetUpperBound(0)
-            table(attr(i, 0)) = attr(i, 1)
-        Next
-        Return table
-    End Function
-
     <Fact>
     Public Sub ReadSeriesJoinsItsYearlyWindowsWithNAInTheGaps()
         Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing, err As String = ""
