@@ -6,7 +6,6 @@ Imports CensusDatabaseMgr
 ''' </summary>
 Public Class frmPickSeries
     Dim mfrmParent As frmMain
-    Dim mPrefs As CensusPrefs
     Dim mdsInfo As jsonResponseReader.datasetObject
     Dim mSelectedVariables As Hashtable
     Dim mgeolist As List(Of String)
@@ -33,7 +32,6 @@ Public Class frmPickSeries
 
         ' Add any initialization after the InitializeComponent() call.
         mfrmParent = frmParent
-        mPrefs = rPrefs
         mdsInfo = rdsInfo
         mSelectedVariables = rvariablesHT
         mgeolist = rGeoList
