@@ -101,19 +101,28 @@ Public Class CensusTests
         Dim silent As New TcpListener(IPAddress.Loopback, 0)
         silent.Start()
         Try
-            Dim driver As New UiDriver()
-            driver.Step("cancel", Function()
-                                      Dim frm = UiDriver.Shown(Of frmWait)()
-                                      If frm Is Nothing Then Return False
-                                      UiDriver.Click(frm, "cmdCancel")
-                                      Return True
-                                  End Function)
+            Dim cancel As Func(Of Boolean) = Function()
+                                                 Dim frm = UiDriver.Shown(Of frmWait)()
+                                                 If frm Is Nothing Then Return False
+                                                 UiDriver.Click(frm, "cmdCancel")
+                                                 Return True
+                                             End Function
+            Dim driver As UiDriver = New UiDriver().Step("cancel", cancel)
             Dim err As String = ""
             Dim url As String = "http://127.0.0.1:" & CType(silent.LocalEndpoint, IPEndPoint).Port & "/data.json"
             Assert.Equal("User cancelled", NewCensus().mPrefs.parser.DownloadData(Nothing, url, err))
             driver.AssertDone()
             Assert.Equal("User cancelled", err)
+            ' The NOAA twin shows the dialog without a parent while frmMain is shown.
+            frmMain.sbDisplayed = True
+            driver = New UiDriver().Step("cancel NOAA", cancel)
+            url &= "?noaa"
+            Assert.Equal("User cancelled", NewNoaa().parser.DownloadData(Nothing, url, err))
+            driver.AssertDone()
+            Assert.Equal("User cancelled", err)
+            Assert.False(clsDownloadCache.GetContent(url, ""))
         Finally
+            frmMain.sbDisplayed = False
             silent.Stop()
         End Try
     End Sub

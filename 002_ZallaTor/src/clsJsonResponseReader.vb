@@ -735,7 +735,7 @@ Public Class clsJsonResponseReader
                 vResult = jsonRC.ShowDialog(rfrmParent)
             Else
                 jsonRC.StartPosition = FormStartPosition.CenterScreen
-                jsonRC.ShowDialog()
+                vResult = jsonRC.ShowDialog()
             End If
 
             vErrorMsg = jsonRC.GetErrorMsg()
