@@ -7,7 +7,6 @@ Imports CensusDatabaseMgr
 Public Class frmPickSeries
     Dim mfrmParent As frmMain
     Dim mdsInfo As jsonResponseReader.datasetObject
-    Dim mSelectedVariables As Hashtable
     Dim mgeolist As List(Of String)
     Dim mRequiredSelections As Hashtable
     Dim mfilterGeoDlgsHT As Hashtable
@@ -33,7 +32,6 @@ Public Class frmPickSeries
         ' Add any initialization after the InitializeComponent() call.
         mfrmParent = frmParent
         mdsInfo = rdsInfo
-        mSelectedVariables = rvariablesHT
         mgeolist = rGeoList
         mFilterQryStr = geoStr
         mRequiredSelections = requiredSelections
@@ -42,7 +40,7 @@ Public Class frmPickSeries
         mfilterOptionsDlgsHT = filterOptionsDlgsHT
         mpickRequiredIdx = pickRequiredIdx
         Dim variables As New List(Of String)
-        For Each elem As DictionaryEntry In mSelectedVariables
+        For Each elem As DictionaryEntry In rvariablesHT
             variables.Add(elem.Key.ToString)
         Next
         mvariablesStr = String.Join(",", variables)
