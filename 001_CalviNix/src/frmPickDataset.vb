@@ -161,6 +161,8 @@ Public Class frmPickDataset
     End Function
 
     Private Sub ApplyFilter_Click(sender As Object, e As EventArgs) Handles ApplyFilter.Click
+        ' A cancelled or failed catalog download left no table to filter.
+        If mds.Tables.Count = 0 Then Return
         Dim cbstate As CheckState = TimeSeriesOnlyCB.CheckState
         Dim rowFilter As String = ""
         Dim rowFilter2 As String = ""
@@ -250,6 +252,7 @@ Public Class frmPickDataset
     End Sub
 
     Private Sub TimeSeriesOnlyCB_CheckedChanged(sender As Object, e As EventArgs) Handles TimeSeriesOnlyCB.CheckedChanged
+        If mds.Tables.Count = 0 Then Return
         Dim cbstate As CheckState = TimeSeriesOnlyCB.CheckState
         Dim dv As New DataView(mds.Tables(0))
         Dim rowFilter As String

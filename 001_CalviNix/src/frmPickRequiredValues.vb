@@ -27,6 +27,10 @@ Public Class frmPickRequiredValues
     Dim mMaxFilters As Integer = 20
     Dim mRequiredSelections As Hashtable
     Dim mqueryOaramsList As New List(Of String)
+    ''' <summary>
+    ''' This step's selection when it last went Next.
+    ''' </summary>
+    Dim mNextSelection As String = ""
 
     Public Sub New(frmParent As Form, ByRef rPrefs As CensusPrefs, ByRef rdsInfo As jsonResponseReader.datasetObject,
                    ByRef requiredList As List(Of String), ByRef rvariablesHT As Hashtable,
@@ -90,8 +94,11 @@ Public Class frmPickRequiredValues
                     qstr = "&for=" & geoAr(geoAr.Count - 1).Replace("=", ":")
                     For Ic = 0 To geoAr.Count - 2
                         Dim geostr = geoAr(Ic).Replace("=", ":")
+                        ' Parent levels are joined with +, as in in=state:06+county:001.
                         If IsFirst Then
                             inq = "&in="
+                        Else
+                            inq += "+"
                         End If
                         inq += geostr
                         IsFirst = False
@@ -305,9 +312,9 @@ Public Class frmPickRequiredValues
                     mfilterOptionsDlgsHT.Add(mpickRequiredIdx, frmPickRequire)
                 End If
             Else
-                Dim lastSelection As String = String.Join(",", frmPickRequire.mselectedOptionsList)
-                ' The next step keeps its list only when its saved selection string matches this
-                ' one. Otherwise a fresh form replaces it in the shared table and downloads again.
+                Dim lastSelection As String = mNextSelection
+                ' The next step keeps its list and ticks only when this step's selection is the one
+                ' it last went Next with. Otherwise a fresh form replaces it in the shared table.
                 If currSelection.Equals(lastSelection) Then
                     frmPickRequire.mbReloadFrm = False
                 Else
@@ -319,6 +326,7 @@ Public Class frmPickRequiredValues
                 End If
             End If
             frmPickRequire.mpickRequiredIdx = mpickRequiredIdx
+            mNextSelection = currSelection
 
             frmPickRequire.StartPosition = FormStartPosition.CenterParent
             ' The steps open modally one inside another. OK from any later step closes this one
@@ -401,14 +409,14 @@ Public Class frmPickRequiredValues
         ' "*" means Select All is ticked. An empty string means nothing is ticked.
         If x.GetNegDescr.Equals("*") Or x.GetPosDescr.Equals("*") Then
             SelectedItemsText.Text = mOption.ToUpper() & " filters: All"
-        ElseIf x.GetNegDescr.Equals("") Or x.GetPosDescr.Equals("") Then
+        ElseIf x.GetPosDescr.Equals("") Then
             SelectedItemsText.Text = mOption.ToUpper() & " filters: None"
         Else
             Dim posFilterStr As String = mOption.ToUpper() & " filters: " & x.GetPosDescr
             Dim negFilterStr As String = mOption.ToUpper() & " filters: All except " & x.GetNegDescr
             ' The shorter wording is shown. With 30 values and 28 ticked, "All except" and the 2
             ' unticked names wins over 28 names.
-            If posFilterStr.Length > negFilterStr.Length Then
+            If posFilterStr.Length > negFilterStr.Length AndAlso x.GetNegDescr.Length > 0 Then
                 SelectedItemsText.Text = negFilterStr
             Else
                 SelectedItemsText.Text = posFilterStr
@@ -481,8 +489,10 @@ Public Class frmPickRequiredValues
         End If
 
         Dim i As Integer = -1
+        ' Each filter searches the field's full value list, not the items an earlier filter left.
+        ' A failed download left no list.
         Dim fitems As List(Of Object) =
-         (From it In RequiredOptionsCLB.Items.Cast(Of Object)()
+         (From it In If(CType(mrequiredItemsInfo(mOption), List(Of String)), New List(Of String)).Cast(Of Object)()
           Where it.ToString.IndexOf(FindTextBox.Text, StringComparison.CurrentCultureIgnoreCase) >= 0).ToList
         RequiredOptionsCLB.BeginUpdate()
         RequiredOptionsCLB.Items.Clear()

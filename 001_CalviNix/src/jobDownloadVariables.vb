@@ -78,6 +78,7 @@ Public Class jobDownloadVariables
 
                 If CType(theResponse, HttpWebResponse).StatusCode <> HttpStatusCode.OK Then
                     msErrorMsg = "Could not get response object"
+                    Me.RaiseJobCompleted()
                     Exit Sub
                 End If
 

@@ -240,7 +240,7 @@ Public Class jsonResponseReader
         If (clsDownloadCache.GetContent(sURL, sContent)) Then
             ' The returned content is a json file.
             If (Not (sType Is Nothing)) Then
-                sType = clsDownloadCache.GetContentType(vURL)
+                rsContentType = clsDownloadCache.GetContentType(vURL)
             End If
 
             Return sContent
@@ -270,20 +270,23 @@ Public Class jsonResponseReader
             If (dlgResult = Windows.Forms.DialogResult.Cancel) Then
                 sError = "User cancelled"
                 rsErrorMsg = sError
+                frmWait.Dispose()
                 Return sError
 
             ElseIf (dlgResult = DialogResult.No) Then
                 ' On failure, the error text is returned in place of content and is not cached.
                 sError = frmWait.GetErrorMsg
                 rsErrorMsg = sError
+                frmWait.Dispose()
                 Return sError
 
             End If
             sType = frmWait.GetContentType
             If (Not (sType Is Nothing)) Then
-                sType = sType
+                rsContentType = sType
             End If
             sContent = frmWait.GetContent()
+            frmWait.Dispose()
             ' Only results that got past the cancel and failure checks are stored under the URL
             ' for later calls.
             clsDownloadCache.AddFile(sURL, sContent, sType)
@@ -982,8 +985,8 @@ Public Class jsonResponseReader
         Dim errorMsg As String = ""
         Dim msgTitle = "Attributes for " + varName
         jsonDoc = DownloadData(Nothing, vURL, errorMsg, msgTitle, sContentType) ' The caller should verify cached data.
-        ' A reply of {} is treated as having no attributes.
-        If jsonDoc.Length > 0 And jsonDoc.Equals("{}") = False Then
+        ' A reply of {}, a cancel or a failed download is treated as having no attributes.
+        If errorMsg.Length = 0 And jsonDoc.Length > 0 And jsonDoc.Equals("{}") = False Then
 
             ParseSingleVariableResponse(jsonDoc, seriesAttributeInfo)
         End If
@@ -1010,9 +1013,10 @@ Public Class jsonResponseReader
         Dim bFirstExtraParam As Boolean = True
         Dim predicates As List(Of KeyValuePair(Of String, String)) = Nothing
         Dim parametersStr As String = ""
-        ' Nothing means the id was rejected; rErrorMessage already holds the reason.
+        ' Nothing means the id was rejected; rErrorMessage already holds the reason, and GetData
+        ' returns Nothing too.
         predicates = BuildParamsListForObject(id, datasetname, variableName, parametersStr, rErrorMessage)
-        If (predicates Is Nothing) Then Return dataHT
+        If (predicates Is Nothing) Then Return Nothing
 
         ' The dataset catalog, variable list and geography list each come through DownloadData, so
         ' the download cache is checked before any request.
@@ -1025,6 +1029,10 @@ Public Class jsonResponseReader
 
         Dim requiredList As List(Of String) = GetRequiredVariablesForUrl(Nothing, jsonUrl)
         Dim variable As variableObject = FindVariableName(Nothing, jsonUrl, variableName)
+        If variable Is Nothing Then
+            rErrorMessage = "Variable " & variableName & " not found in dataset " & datasetname
+            Return Nothing
+        End If
         ' variableName takes the dataset's own spelling, since the variable lookup ignores case.
         variableName = variable.variableName
 
@@ -1052,7 +1060,7 @@ Public Class jsonResponseReader
                 Dim testgeo = geolevel.name.ToUpper
                 Dim testName = "Default Geography"
                 If testgeo.ToLower.Equals(testName.ToLower) Then ' bypasss the default geo (should happen only once)
-                    Exit For
+                    Continue For
                 End If
                 ' The geography name is upper-cased before the comparison, so a predicate selects
                 ' a geography only when its name is written in upper case in the id, such as
@@ -1192,6 +1200,10 @@ Public Class jsonResponseReader
         Dim sContentType As String = ""
         Dim msgTitle = "Data for " + variableName
         jsonDoc = DownloadData(Nothing, url, vErrorDescription, msgTitle, sContentType) ' The caller should verify cached data.
+        If vErrorDescription.Length > 0 Then
+            rErrorMessage = vErrorDescription
+            Return Nothing
+        End If
         dataHT = ParseDataResponse(jsonDoc, variableName, bIsTimeseries)
 
         If dataHT.Count > 0 Then
@@ -1333,6 +1345,8 @@ Public Class jsonResponseReader
 
         ' The attribute table ignores case, so FREQ and freq are one key.
         Dim dataHT As SortedList = GetData(id, seriesAttrHT, rErrorMessage)
+        ' A rejected id or a failed download gives False, with rErrorMessage set.
+        If dataHT Is Nothing Then Return False
         ' With data, the attributes are returned and the values are widened to a full period range
         ' with NA in the gaps.
         If dataHT IsNot Nothing And dataHT.Count > 0 Then
@@ -1379,6 +1393,8 @@ Public Class jsonResponseReader
                 lastDate = New DateTime(laststr.Substring(0, 4), laststr.Substring(5, 2), 1)
             Case "Q"
                 startDate = GetQuarterStartDate(startstr)
+                ' The loop ends once it has generated the last key's quarter.
+                quarterNo = laststr.Substring(5, 1)
                 If (startstr.Equals(laststr)) Then
                     lastDate = startDate
                 Else
@@ -1487,14 +1503,15 @@ Public Class jsonResponseReader
 
 
     ''' <summary>
-    ''' Same range as AddMissingData, but every period is NA. vFreq is compared as given, so only
-    ''' upper-case Y, M or Q expand a range. Any other value leaves a single entry for startdt.
+    ''' Same range as AddMissingData, but every period is NA. vFreq is upper-cased as there, so Y,
+    ''' M or Q in either case expand a range. Any other value leaves a single entry for startdt.
     ''' </summary>
     Public Function AddAllNAs(ByVal vFreq As String, ByVal startdt As String, ByVal lastdt As String) As Dictionary(Of String, String)
         Dim expandedData As Dictionary(Of String, String) = New Dictionary(Of String, String)
         Dim startDate As DateTime
         Dim lastDate As DateTime
         Dim quarterNo As Integer = 1
+        vFreq = vFreq.ToUpper
         Select Case vFreq
             Case "Y"
                 startDate = New DateTime(startdt, 1, 1)
@@ -1504,6 +1521,7 @@ Public Class jsonResponseReader
                 lastDate = New DateTime(lastdt.Substring(0, 4), lastdt.Substring(5, 2), 1)
             Case "Q"
                 startDate = GetQuarterStartDate(startdt)
+                quarterNo = lastdt.Substring(5, 1)
                 If (startdt.Equals(lastdt)) Then
                     lastDate = startDate
                 Else
@@ -1764,9 +1782,9 @@ Public Class jsonResponseReader
                 ' Now we need a match expression
                 Dim testId As String = ID.ToLower
                 ' Like treats * as any run of characters, ? as one character and # as one digit.
-                ' The candidate is lower-cased first, and that lower-cased id is its key in the
-                ' result.
-                Dim searchTest As Boolean = testId Like searchExpression
+                ' The candidate and the expression are lower-cased first, and the lower-cased id
+                ' is its key in the result.
+                Dim searchTest As Boolean = testId Like searchExpression.ToLower
                 If (searchTest) Then
                     matchHT.Add(testId, hasTable)
                 End If
@@ -1787,8 +1805,9 @@ Public Class jsonResponseReader
 
         Dim attribsHT As Hashtable
         attribsHT = New Hashtable(StringComparer.InvariantCultureIgnoreCase)
-        ' Attributes are found by fetching the data itself; the data are then discarded.
-        GetData(id, attribsHT, rErrorMessage)
+        ' Attributes are found by fetching the data itself; the data are then discarded. When
+        ' GetData fails, no attributes are returned.
+        If GetData(id, attribsHT, rErrorMessage) Is Nothing Then attribsHT.Clear()
 
         Return attribsHT
     End Function
