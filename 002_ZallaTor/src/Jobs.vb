@@ -489,6 +489,8 @@ Public Class jobDownloadStationData
                 Dim vUrl As String = url
                 Dim sContent As String = ""
                 Dim sContentType As String = ""
+                ' Cleared so that a failed request does not reuse the previous url's body.
+                msContents = ""
 
                 Dim content2IsFromCache As Boolean = False
                 If clsDownloadCache.GetContent(vUrl, sContent) Then
@@ -577,6 +579,8 @@ Public Class jobDownloadStationData
                     End Try
                 End If
 
+                ' A url whose request failed adds no rows; its error stays in msErrorMsg.
+                If msContents.Length = 0 Then Exit Do
                 ' The parsed value is taken as the total result count and turned into a page count
                 ' by rounding up: 2500 results with Limit 1000 give 2500 \ 1000 = 2, plus one for
                 ' the remainder of 500, so 3 pages.

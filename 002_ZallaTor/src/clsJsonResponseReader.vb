@@ -88,7 +88,7 @@ Public Class clsJsonResponseReader
 
         ' get number of years from start to END, both counted, so that the windows reach the end
         vNumOfYears = Convert.ToDateTime(sEndDate).Year - Convert.ToDateTime(sStartDate).Year + 1
-        vDatesToGet = CInt(vNumOfYears / mYearsPerQuery)
+        vDatesToGet = vNumOfYears \ mYearsPerQuery
         vExtra = 0
 
         'vNumOfYears should be less than the max given yrsPerQuery
@@ -190,7 +190,7 @@ Public Class clsJsonResponseReader
                 ConvertHT_2_ObjectArray(vDataWithoutGaps, vals, ids)
             Else
                 'if there is no data, add NAs for the time period
-                Dim vDataNotFound As Dictionary(Of String, String) = AddAllNAs(vFrequency, CStr(mySDate), CStr(myEDate))
+                Dim vDataNotFound As Dictionary(Of String, String) = AddAllNAs(vFrequency, seriesInfo.Item("start"), CStr(myEDate))
                 ConvertHT_2_ObjectArray(vDataNotFound, vals, ids)
             End If
 
@@ -406,9 +406,9 @@ Public Class clsJsonResponseReader
 
                 ' Only wildcard searches add results; a search without "*" returns an empty table.
                 If InStr(searchExpression, "*") > 0 Then
-                    ' The name is lower-cased before the Like test. "*" matches any run of
-                    ' characters, but the pattern must cover the whole name.
-                    If vSeriesName.ToLower Like searchExpression Then
+                    ' The name and the pattern are lower-cased before the Like test. "*" matches
+                    ' any run of characters, but the pattern must cover the whole name.
+                    If vSeriesName.ToLower Like searchExpression.ToLower Then
                         vResults.Add(vSeriesName, vMetadata)
                     End If
                 End If
@@ -542,6 +542,11 @@ Public Class clsJsonResponseReader
                 vOnlyEndUrl = DownloadData(frmParent, vSeriresEndUrl, vContentType, "results for " & vSeriesInfo.Item("description"))
                 'need the result count to find last result of query
                 miResultsCount = GetResultSetCount(vOnlyEndUrl)
+                ' With no value in those last years, the last value is the last of the whole range.
+                If miResultsCount = 0 Then
+                    vStartDate2 = vStartDate1.ToString("yyyy-MM-dd")
+                    miResultsCount = vNumOfObs
+                End If
 
                 Dim vLastUpdated As DateTime
                 Dim vEndDateUrl As String = ""
@@ -720,7 +725,7 @@ Public Class clsJsonResponseReader
         ' offset is cached on its own.
         If clsDownloadCache.GetContent(vKey, response) = True Then
             If vContentType IsNot Nothing Then
-                vContentType = clsDownloadCache.GetContentType(vURL)
+                rsContentType = clsDownloadCache.GetContentType(vURL)
             End If
             Return response
         End If
@@ -756,7 +761,7 @@ Public Class clsJsonResponseReader
 
                 vContentType = jsonRC.GetContentType
                 If vContentType IsNot Nothing Then
-                    vContentType = vContentType
+                    rsContentType = vContentType
                 End If
 
                 response = jsonRC.GetContent()
@@ -768,6 +773,9 @@ Public Class clsJsonResponseReader
             vDownloadInput.vRegKey = mPrefs.APIKey
             jsonRC.DownloadTask1(vDownloadInput)
 
+            ' A failed download is reported and not cached, so a later call tries again.
+            rsErrorMsg = jsonRC.GetErrorMsg()
+            If rsErrorMsg.Length > 0 Then Return ""
             response = jsonRC.GetContent()
 
             vContentType = jsonRC.GetContentType
@@ -833,7 +841,8 @@ Public Class clsJsonResponseReader
     '   dataset name, start date, end date, frequency, yrsPerQuery
     Public Function ParseDataSetsResponse(vResponse As String) As Hashtable
 
-        Dim vResults As New Hashtable
+        ' Keyed by dataset id without regard to case, as the service compares ids.
+        Dim vResults As New Hashtable(StringComparer.OrdinalIgnoreCase)
 
         Try
             Dim results As JToken = JObject.Parse(vResponse)("results")
