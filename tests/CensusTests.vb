@@ -24,6 +24,24 @@ Public Class CensusTests
         Assert.Equal("06", table("STATE"))
         Assert.Equal("u", table("freq"))
         Assert.Equal("2019", table("Dataset Vintage"))
+        ' A variable document that cannot be had adds no attributes.
+        Dim parser As jsonResponseReader = NewCensus().mPrefs.parser
+        Dim extra As New Hashtable
+        parser.GetAdditionalVarAttributes(BaseURL() & "/census/data/2019/pep/charage", "NOPE", extra)
+        Assert.Empty(extra)
+        ' A geography list whose Default Geography comes first still selects the levels of the id.
+        Dim own As StandIn.ServiceStandIn = StartStandIn()
+        Try
+            Dim mgr As CensusDatabaseMgr = NewCensus()
+            mgr.mPrefs.ServerURL = own.BaseURL & "/census"
+            clsDownloadCache.AddFile(own.BaseURL & "/census/data/2019/pep/charage/geography.json?key=" & CensusKey,
+                                     "{""fips"":[{""name"":""state"",""geoLevelDisplay"":""040""},{""name"":""county"",""geoLevelDisplay"":""050"",""requires"":[""state""]}," &
+                                     "{""default"":[{""geoLevelId"":""000""}],""isDefault"":""true""}]}", "application/json")
+            Assert.True(mgr.ReadSeriesAttributes("charage___POP__STATE=06__COUNTY=001__AGEGROUP=1", attr, err))
+            Assert.Equal(1, Attributes(attr)("end"))
+        Finally
+            own.Stop()
+        End Try
     End Sub
 
     <Fact>
@@ -31,6 +49,7 @@ Public Class CensusTests
         Dim err As String = ""
         Dim found As Hashtable = NewCensus().SearchSeriesByAttributes("resconst___c*", err)
         Assert.Equal({"resconst___category_code", "resconst___cell_value"}, found.Keys.Cast(Of String).OrderBy(Function(k) k))
+        Assert.Equal(2, NewCensus().SearchSeriesByAttributes("RESCONST___C*", err).Count)
         ' Without a * nothing is searched.
         Assert.Empty(NewCensus().SearchSeriesByAttributes("resconst___cell_value", err))
     End Sub
@@ -144,13 +163,29 @@ Public Class CensusTests
     End Sub
 
     <Fact>
-    Public Sub SeriesIdsWithAWildCardAreRefused()
-        Dim parser As jsonResponseReader = NewCensus().mPrefs.parser
-        Dim err As String = ""
-        Assert.Null(parser.BuildParamsListForObject("res*___cell_value", "", "", "", err))
+    Public Sub RefusedIdsAndFailedDownloadsReadAsFalseWithTheReason()
+        Dim mgr As CensusDatabaseMgr = NewCensus()
+        Dim attr As Object = Nothing, vals As Object = Nothing, ids As Object = Nothing, err As String = ""
+        Assert.False(mgr.ReadSeries("res*___cell_value", attr, vals, ids, err))
         Assert.Contains("Dataset", err)
-        Assert.Null(parser.BuildParamsListForObject("resconst___cell_value__CATEGORY_CODE=*", "", "", "", err))
+        Assert.False(mgr.ReadSeries("resconst___cell_value__CATEGORY_CODE=*", attr, vals, ids, err))
         Assert.Contains("required", err)
+        Assert.False(mgr.ReadSeries("resconst___NOPE__CATEGORY_CODE=STARTS", attr, vals, ids, err))
+        Assert.Contains("NOPE", err)
+        ' The service refuses the data request: its error is not read as data.
+        Dim errorBox As UiDriver = New UiDriver().Step("error box", AddressOf UiDriver.CloseMessageBox)
+        err = ""
+        Assert.False(mgr.ReadSeries("charage___POP__STATE=06__NOPE=1", attr, vals, ids, err))
+        Assert.Equal(0, errorBox.StepsTaken())
+        Assert.NotEqual("", err)
+    End Sub
+
+    <Fact>
+    Public Sub QuarterlyDataEndAtTheirLastQuarter()
+        Dim data As New SortedList From {{"2019Q2", "5"}, {"2020Q3", "7"}}
+        Dim filled As Dictionary(Of String, String) = NewCensus().mPrefs.parser.AddMissingData("Q", data)
+        Assert.Equal({"2019Q2", "2019Q3", "2019Q4", "2020Q1", "2020Q2", "2020Q3"}, filled.Keys)
+        Assert.Equal("7", filled("2020Q3"))
     End Sub
 
 End Class

@@ -79,6 +79,14 @@ Public Class UiDriver
         Assert.Equal(mSteps.Count, mNext)
     End Sub
 
+    ''' <summary>
+    ''' Stops the steps; how many were taken.
+    ''' </summary>
+    Public Function StepsTaken() As Integer
+        mTimer.Stop()
+        Return mNext
+    End Function
+
     Private Sub mTimer_Tick(sender As Object, e As EventArgs) Handles mTimer.Tick
         If mNext >= mSteps.Count Then
             mTimer.Stop()

@@ -27,6 +27,12 @@ Public Class NoaaTests
         Assert.Equal(1096, table("obs"))
         Assert.Equal("D", table("freq"))
         Assert.Equal("LOS ANGELES INTERNATIONAL AIRPORT, CA US", table("station name").ToString())
+        ' A lower-case dataset id, as the search gives it.
+        Assert.True(NewNoaa().ReadSeriesAttributes("GHCND:USW00023174.tmax.ghcnd.fips:06.20120101.20141231", attr, err))
+        Assert.Equal("Daily Summaries", Attributes(attr)("dataset name"))
+        ' No value in the last year asked for: the last value is the last of the whole range.
+        Assert.True(NewNoaa().ReadSeriesAttributes("GHCND:USW00023174.TMAX.GHCND.FIPS:06.20120101.20161231", attr, err))
+        Assert.Equal("2014-12-31T00:00:00", Attributes(attr)("end"))
     End Sub
 
     <Fact>
@@ -35,6 +41,7 @@ Public Class NoaaTests
         Dim found As Hashtable = NewNoaa().SearchSeriesByAttributes("*.tmax.ghcnd.fips:06.20120101.20141231", err)
         Assert.Equal({"GHCND:USW00023174.tmax.ghcnd.fips:06.20120101.20141231", "GHCND:USW00093230.tmax.ghcnd.fips:06.20120101.20141231"},
                      found.Keys.Cast(Of String).OrderBy(Function(k) k))
+        Assert.Equal(2, NewNoaa().SearchSeriesByAttributes("*.TMAX.GHCND.FIPS:06.20120101.20141231", err).Count)
         ' A wild card outside the station part is refused.
         Assert.Null(NewNoaa().SearchSeriesByAttributes("GHCND:USW00023174.t*.ghcnd.fips:06.20120101", err))
         Assert.StartsWith("Wild card", err)
@@ -42,6 +49,12 @@ Public Class NoaaTests
 
     <Fact>
     Public Sub StationAndDataSetInfoComeFromTheServerSetting()
+        ' A refused token is reported and not kept, so the next call asks again.
+        Dim refused As NOAADatabaseMgr = NewNoaa()
+        refused.mPrefs.APIKey = "refused-token"
+        Dim err As String = ""
+        Assert.Equal("", refused.parser.DownloadData(Nothing, BaseURL() & "/noaa/stations/GHCND:USW00024229", err))
+        Assert.NotEqual("", err)
         Dim parser As clsJsonResponseReader = NewNoaa().parser
         Dim station As Hashtable = parser.ReadStationInfo("GHCND:USW00024229")
         Assert.Equal("PORTLAND INTERNATIONAL AIRPORT, OR US", station("name").ToString())
@@ -87,11 +100,14 @@ Public Class NoaaTests
     Public Sub StationDataJobGivesARowForEachStationAndDataType()
         Dim mgr As NOAADatabaseMgr = NewNoaa()
         Dim rows As New Collection
-        Dim urls As New List(Of String) From {mgr.mPrefs.ServerURL & "/stations?limit=1000&locationid=FIPS:06&datasetid=GHCND&datatypeid=TMAX&datatypeid=SNOW"}
-        Dim job As New jobDownloadStationData(rows, 1, "Stations", "ST", mgr.parser, mgr.mPrefs, "GHCND",
+        ' The second url fails, and adds no rows of the first one's reply.
+        Dim urls As New List(Of String) From {mgr.mPrefs.ServerURL & "/stations?limit=1000&locationid=FIPS:06&datasetid=GHCND&datatypeid=TMAX&datatypeid=SNOW",
+                                              mgr.mPrefs.ServerURL & "/nostations?limit=1000&locationid=FIPS:06&datasetid=GHCND&datatypeid=PRCP"}
+        Dim job As New jobDownloadStationData(rows, 2, "Stations", "ST", mgr.parser, mgr.mPrefs, "GHCND",
                                               New List(Of KeyValuePair(Of String, String)), urls, NoaaToken,
                                               DataTypesOf("locationid=FIPS:06"))
         job.DownloadTask(Nothing)
+        Assert.NotEqual("", job.GetErrorMsg())
         Assert.Equal(2, rows.Count)
         Dim snow As jobDownloadStationData.CollInfo = rows("GHCND:USW00093230_SNOW")
         Assert.Equal("SOUTH LAKE TAHOE AIRPORT, CA US", snow.StationNm)

@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports CensusDatabaseMgr
 
 Public Class WizardTests
@@ -38,6 +40,8 @@ Public Class WizardTests
     Public Sub BrowsePicksATimeSeries()
         Dim mgr As CensusDatabaseMgr = NewCensus()
         Dim firstValues As Form = Nothing
+        Dim secondValues As Form = Nothing
+        Dim secondTicks As Integer = 0
         Dim driver As New UiDriver()
         driver.Step("datasets", Function()
                                     Dim frm = UiDriver.Shown(Of frmPickDataset)()
@@ -74,13 +78,28 @@ Public Class WizardTests
                                                  UiDriver.Click(firstValues, "cmdNext")
                                                  Return True
                                              End Function).
-               Step("second required values", Function()
-                                                  Dim frm = StepWithList(Of frmPickRequiredValues)("RequiredOptionsCLB", firstValues)
-                                                  If frm Is Nothing Then Return False
-                                                  UiDriver.Tick(UiDriver.Ctl(Of CheckedListBox)(frm, "RequiredOptionsCLB"), "STARTS", "TOTAL")
-                                                  UiDriver.Click(frm, "cmdNext")
-                                                  Return True
-                                              End Function).
+               Step("second required values, then back", Function()
+                                                            secondValues = StepWithList(Of frmPickRequiredValues)("RequiredOptionsCLB", firstValues)
+                                                            If secondValues Is Nothing Then Return False
+                                                            Dim list = UiDriver.Ctl(Of CheckedListBox)(secondValues, "RequiredOptionsCLB")
+                                                            UiDriver.Tick(list, "STARTS", "TOTAL")
+                                                            secondTicks = list.CheckedItems.Count
+                                                            UiDriver.Click(secondValues, "cmdBack")
+                                                            Return True
+                                                        End Function).
+               Step("first again, same choices", Function()
+                                                     If UiDriver.Shown(Of frmPickRequiredValues)() IsNot firstValues Then Return False
+                                                     UiDriver.Click(firstValues, "cmdNext")
+                                                     Return True
+                                                 End Function).
+               Step("second again, ticks kept", Function()
+                                                    Dim frm = StepWithList(Of frmPickRequiredValues)("RequiredOptionsCLB", firstValues)
+                                                    If frm Is Nothing Then Return False
+                                                    Assert.Same(secondValues, frm)
+                                                    Assert.Equal(secondTicks, UiDriver.Ctl(Of CheckedListBox)(frm, "RequiredOptionsCLB").CheckedItems.Count)
+                                                    UiDriver.Click(frm, "cmdNext")
+                                                    Return True
+                                                End Function).
                Step("series", AddressOf FinishSeries)
         Dim ids() As String = mgr.BrowseSeries()
         driver.AssertDone()
@@ -116,7 +135,7 @@ Public Class WizardTests
                                            If states Is Nothing Then Return False
                                            Dim levels = UiDriver.Ctl(Of ComboBox)(states, "GeoLevelCB")
                                            If levels.Items.Count = 0 Then Return False
-                                           Assert.Equal({"us", "state", "county"}, levels.Items.Cast(Of String))
+                                           Assert.Equal({"us", "state", "county", "tract"}, levels.Items.Cast(Of String))
                                            UiDriver.Post(states, Sub() levels.SelectedItem = "county")
                                            Return True
                                        End Function).
@@ -165,14 +184,57 @@ Public Class WizardTests
 
     <Fact>
     Public Sub ClosingAStepEndsTheBrowseWithNothing()
+        ' The catalog request hangs and is cancelled; the filters then have no table to filter.
+        Dim silent As New TcpListener(IPAddress.Loopback, 0)
+        silent.Start()
+        Dim mgr As CensusDatabaseMgr = NewCensus()
+        mgr.mPrefs.ServerURL = "http://127.0.0.1:" & CType(silent.LocalEndpoint, IPEndPoint).Port
         Dim driver As New UiDriver()
-        driver.Step("close datasets", Function()
-                                          Dim frm = UiDriver.Shown(Of frmPickDataset)()
-                                          If frm Is Nothing Then Return False
-                                          UiDriver.Post(frm, AddressOf frm.Close)
-                                          Return True
-                                      End Function)
-        Assert.Null(NewCensus().BrowseSeries())
+        driver.Step("cancel the catalog", Function()
+                                              Dim frm = UiDriver.Shown(Of frmWait)()
+                                              If frm Is Nothing Then Return False
+                                              UiDriver.Click(frm, "cmdCancel")
+                                              Return True
+                                          End Function).
+               Step("filters, then close datasets", Function()
+                                                        Dim frm = UiDriver.Shown(Of frmPickDataset)()
+                                                        If frm Is Nothing Then Return False
+                                                        Dim timeSeriesOnly = UiDriver.Ctl(Of CheckBox)(frm, "TimeSeriesOnlyCB")
+                                                        timeSeriesOnly.Checked = Not timeSeriesOnly.Checked
+                                                        UiDriver.Ctl(Of Button)(frm, "ApplyFilter").PerformClick()
+                                                        UiDriver.Post(frm, AddressOf frm.Close)
+                                                        Return True
+                                                    End Function)
+        Try
+            Assert.Null(mgr.BrowseSeries())
+            driver.AssertDone()
+        Finally
+            silent.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RequiredValuesOfATractAreFilteredFromTheWholeList()
+        Dim mgr As CensusDatabaseMgr = NewCensus()
+        Dim dsInfo As New jsonResponseReader.datasetObject With {.accessURl = BaseURL() & "/census/data/2019/pep/charage", .title = "charage"}
+        Dim frm As New frmPickRequiredValues(New frmMain(mgr.mPrefs), mgr.mPrefs, dsInfo, New List(Of String) From {"AGEGROUP"},
+                                             New Hashtable From {{"POP", Nothing}}, New Hashtable,
+                                             New List(Of String) From {"state=06__county=001__tract=400100"}, New Hashtable,
+                                             New Hashtable, "", 3, New Hashtable, New Hashtable, 0)
+        Dim driver As New UiDriver()
+        driver.Step("filter twice", Function()
+                                        If StepWithList(Of frmPickRequiredValues)("RequiredOptionsCLB") Is Nothing Then Return False
+                                        Dim list = UiDriver.Ctl(Of CheckedListBox)(frm, "RequiredOptionsCLB")
+                                        Assert.Equal({"0", "1"}, list.Items.Cast(Of String))
+                                        For Each value As String In {"0", "1"}
+                                            UiDriver.Ctl(Of TextBox)(frm, "FindTextBox").Text = value
+                                            UiDriver.Ctl(Of Button)(frm, "btnFilter").PerformClick()
+                                            Assert.Equal({value}, list.Items.Cast(Of String))
+                                        Next
+                                        UiDriver.Post(frm, AddressOf frm.Close)
+                                        Return True
+                                    End Function)
+        frm.ShowDialog()
         driver.AssertDone()
     End Sub
 
