@@ -1021,6 +1021,11 @@ Public Class jsonResponseReader
         ' The dataset catalog, variable list and geography list each come through DownloadData, so
         ' the download cache is checked before any request.
         Dim ds = FindDataset(datasetname)
+        ' Nothing when the catalog download was cancelled or failed, as FindDataset has shown.
+        If ds Is Nothing Then
+            rErrorMessage = "The dataset catalog could not be read"
+            Return Nothing
+        End If
         Dim jsonUrl = ds.accessURl
         Dim variableTitle = ds.title
         Dim vintage = ds.c_vintage
@@ -1748,7 +1753,9 @@ Public Class jsonResponseReader
         ' against the whole rebuilt id.
         Dim params = BuildParamsListForObject(searchExpression, datasetname, variableName, parametersStr, errorMsg)
 
-        Dim dsURL As String = FindDataset(datasetname).accessURl
+        Dim dsURL As String = FindDataset(datasetname)?.accessURl
+        ' A refused or unknown dataset name, or a catalog that could not be read, has no variables.
+        If dsURL Is Nothing Then Return matchHT
 
         Dim varsForUrl As List(Of String)
         varsForUrl = GetVariablesForUrl(Nothing, dsURL)

@@ -465,6 +465,11 @@ Public Class clsJsonResponseReader
         'Queries Data Set Information based on Dataset ID 
         'called here one time to access current state of dataset and data in dataset
         Dim vDataSetInfo As Hashtable = ReadDataSetInfo(myObj.datasetID)
+        ' Nothing for a dataset the service does not list, or a list that could not be read.
+        If vDataSetInfo Is Nothing Then
+            errorMsg = "Dataset " & myObj.datasetID & " not found"
+            Return False
+        End If
 
         vSeriesInfo.Add("dataset", myObj.datasetID)
         vSeriesInfo.Add("dataset name", vDataSetInfo.Item("name"))
