@@ -50,6 +50,11 @@ Public Class CensusTests
         Dim found As Hashtable = NewCensus().SearchSeriesByAttributes("resconst___c*", err)
         Assert.Equal({"resconst___category_code", "resconst___cell_value"}, found.Keys.Cast(Of String).OrderBy(Function(k) k))
         Assert.Equal(2, NewCensus().SearchSeriesByAttributes("RESCONST___C*", err).Count)
+        ' A wild card in the dataset name is refused, with no error box.
+        Dim errorBox As UiDriver = New UiDriver().Step("error box", AddressOf UiDriver.CloseMessageBox)
+        Assert.Empty(NewCensus().SearchSeriesByAttributes("res*___cell_value", err))
+        Assert.Equal(0, errorBox.StepsTaken())
+        Assert.Contains("Dataset", err)
         ' Without a * nothing is searched.
         Assert.Empty(NewCensus().SearchSeriesByAttributes("resconst___cell_value", err))
     End Sub
@@ -178,6 +183,15 @@ Public Class CensusTests
         Assert.False(mgr.ReadSeries("charage___POP__STATE=06__NOPE=1", attr, vals, ids, err))
         Assert.Equal(0, errorBox.StepsTaken())
         Assert.NotEqual("", err)
+        ' The catalog cannot be had: its error is shown, and the read fails.
+        Dim closed As New TcpListener(IPAddress.Loopback, 0)
+        closed.Start()
+        mgr.mPrefs.ServerURL = "http://127.0.0.1:" & CType(closed.LocalEndpoint, IPEndPoint).Port
+        closed.Stop()
+        errorBox = New UiDriver().Step("catalog error box", AddressOf UiDriver.CloseMessageBox)
+        Assert.False(mgr.ReadSeries("charage___POP__STATE=06", attr, vals, ids, err))
+        errorBox.AssertDone()
+        Assert.Contains("catalog", err)
     End Sub
 
     <Fact>

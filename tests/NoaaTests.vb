@@ -33,6 +33,9 @@ Public Class NoaaTests
         ' No value in the last year asked for: the last value is the last of the whole range.
         Assert.True(NewNoaa().ReadSeriesAttributes("GHCND:USW00023174.TMAX.GHCND.FIPS:06.20120101.20161231", attr, err))
         Assert.Equal("2014-12-31T00:00:00", Attributes(attr)("end"))
+        ' A dataset the service does not list.
+        Assert.False(NewNoaa().ReadSeriesAttributes("GHCND:USW00023174.TMAX.NOPE.FIPS:06.20120101.20141231", attr, err))
+        Assert.Contains("NOPE", err)
     End Sub
 
     <Fact>
