@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 Public Class CensusTests
 
     <Fact>
@@ -122,24 +119,17 @@ Public Class CensusTests
 
     <Fact>
     Public Sub WaitDialogCancelEndsADownloadThatHangs()
-        Dim silent As New TcpListener(IPAddress.Loopback, 0)
-        silent.Start()
+        Dim silent As TcpListener = SilentListener()
         Try
-            Dim cancel As Func(Of Boolean) = Function()
-                                                 Dim frm = UiDriver.Shown(Of frmWait)()
-                                                 If frm Is Nothing Then Return False
-                                                 UiDriver.Click(frm, "cmdCancel")
-                                                 Return True
-                                             End Function
-            Dim driver As UiDriver = New UiDriver().Step("cancel", cancel)
+            Dim driver As UiDriver = New UiDriver().Step("cancel", AddressOf UiDriver.CancelWait)
             Dim err As String = ""
-            Dim url As String = "http://127.0.0.1:" & CType(silent.LocalEndpoint, IPEndPoint).Port & "/data.json"
+            Dim url As String = URLOf(silent) & "/data.json"
             Assert.Equal("User cancelled", NewCensus().mPrefs.parser.DownloadData(Nothing, url, err))
             driver.AssertDone()
             Assert.Equal("User cancelled", err)
             ' The NOAA twin shows the dialog without a parent while frmMain is shown.
             frmMain.sbDisplayed = True
-            driver = New UiDriver().Step("cancel NOAA", cancel)
+            driver = New UiDriver().Step("cancel NOAA", AddressOf UiDriver.CancelWait)
             url &= "?noaa"
             Assert.Equal("User cancelled", NewNoaa().parser.DownloadData(Nothing, url, err))
             driver.AssertDone()
@@ -184,9 +174,8 @@ Public Class CensusTests
         Assert.Equal(0, errorBox.StepsTaken())
         Assert.NotEqual("", err)
         ' The catalog cannot be had: its error is shown, and the read fails.
-        Dim closed As New TcpListener(IPAddress.Loopback, 0)
-        closed.Start()
-        mgr.mPrefs.ServerURL = "http://127.0.0.1:" & CType(closed.LocalEndpoint, IPEndPoint).Port
+        Dim closed As TcpListener = SilentListener()
+        mgr.mPrefs.ServerURL = URLOf(closed)
         closed.Stop()
         errorBox = New UiDriver().Step("catalog error box", AddressOf UiDriver.CloseMessageBox)
         Assert.False(mgr.ReadSeries("charage___POP__STATE=06", attr, vals, ids, err))

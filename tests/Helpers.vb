@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ' Forms and the process-wide download cache are shared, so the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
@@ -12,9 +9,21 @@ Public Module Services
     Public Const NoaaToken As String = "noaa-stand-in-token"
     Private mStandIn As StandIn.ServiceStandIn
 
+    ''' <summary>
+    ''' A loopback listener that takes connections and never answers them.
+    ''' </summary>
+    Public Function SilentListener() As TcpListener
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Return listener
+    End Function
+
+    Public Function URLOf(listener As TcpListener) As String
+        Return "http://127.0.0.1:" & CType(listener.LocalEndpoint, IPEndPoint).Port
+    End Function
+
     Public Function StartStandIn() As StandIn.ServiceStandIn
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
+        Dim probe As TcpListener = SilentListener()
         Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         Dim standIn As New StandIn.ServiceStandIn(port)
@@ -140,6 +149,16 @@ Public Class UiDriver
         Dim button As Button = Ctl(Of Button)(frm, name)
         Post(frm, Sub() button.PerformClick())
     End Sub
+
+    ''' <summary>
+    ''' Cancels the wait dialog that is shown, if any; True when there was one.
+    ''' </summary>
+    Public Shared Function CancelWait() As Boolean
+        Dim frm = Shown(Of frmWait)()
+        If frm Is Nothing Then Return False
+        Click(frm, "cmdCancel")
+        Return True
+    End Function
 
     ''' <summary>
     ''' Closes the message box that is shown, if any; True when there was one.

@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 Public Class NoaaTests
     Private Const DailyId As String = "GHCND:USW00023174.TMAX.GHCND.FIPS:06.20120101.20141231"
 
@@ -120,11 +117,10 @@ Public Class NoaaTests
 
     <Fact>
     Public Sub PerformActionShowsTheJobWhileTheMainWindowIsShown()
-        Dim silent As New TcpListener(IPAddress.Loopback, 0)
-        silent.Start()
+        Dim silent As TcpListener = SilentListener()
         frmMain.sbDisplayed = True
         Try
-            Dim url As String = "http://127.0.0.1:" & CType(silent.LocalEndpoint, IPEndPoint).Port & "/data"
+            Dim url As String = URLOf(silent) & "/data"
             Dim job As New jobDownloadData(New Hashtable, 1, "Getting results", New List(Of String) From {url}, NoaaToken, NewNoaa().parser)
             Dim driver As New UiDriver()
             driver.Step("progress, cancelled", Function()

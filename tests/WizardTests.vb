@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports CensusDatabaseMgr
 
 Public Class WizardTests
@@ -185,17 +183,11 @@ Public Class WizardTests
     <Fact>
     Public Sub ClosingAStepEndsTheBrowseWithNothing()
         ' The catalog request hangs and is cancelled; the filters then have no table to filter.
-        Dim silent As New TcpListener(IPAddress.Loopback, 0)
-        silent.Start()
+        Dim silent As TcpListener = SilentListener()
         Dim mgr As CensusDatabaseMgr = NewCensus()
-        mgr.mPrefs.ServerURL = "http://127.0.0.1:" & CType(silent.LocalEndpoint, IPEndPoint).Port
+        mgr.mPrefs.ServerURL = URLOf(silent)
         Dim driver As New UiDriver()
-        driver.Step("cancel the catalog", Function()
-                                              Dim frm = UiDriver.Shown(Of frmWait)()
-                                              If frm Is Nothing Then Return False
-                                              UiDriver.Click(frm, "cmdCancel")
-                                              Return True
-                                          End Function).
+        driver.Step("cancel the catalog", AddressOf UiDriver.CancelWait).
                Step("filters, then close datasets", Function()
                                                         Dim frm = UiDriver.Shown(Of frmPickDataset)()
                                                         If frm Is Nothing Then Return False
