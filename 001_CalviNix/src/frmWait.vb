@@ -63,7 +63,7 @@ Public Class frmWait
         mbDownloadTaskStarted = False
         ' IsBackground keeps a hanging request from holding the process open after the forms
         ' close.
-        mThrd = New Thread(New ParameterizedThreadStart(AddressOf Me.DownloadTask1))
+        mThrd = New Thread(New ParameterizedThreadStart(AddressOf Me.DownloadTask))
         mThrd.IsBackground = True
         mThrd.Start(downloadData)
 
@@ -76,8 +76,8 @@ Public Class frmWait
     End Sub
 
 
-    Public Sub DownloadTask1(ByVal data As Object)
-        Dim smSalesPartExistsQurey As String
+    Public Sub DownloadTask(ByVal data As Object)
+        Dim sURL As String
 
         ' The timer ignores ticks until this flag is set, so it never reads the thread state
         ' before the task has begun.
@@ -85,7 +85,7 @@ Public Class frmWait
             mbDownloadTaskStarted = True
         End SyncLock
 
-        smSalesPartExistsQurey = CType(data, DownloadInputData).surl
+        sURL = CType(data, DownloadInputData).surl
 
         Try
             Dim receiveStream As IO.Stream
@@ -96,7 +96,7 @@ Public Class frmWait
 
             ' This setting is process-wide and applies to every later request.
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
-            objWebReq = CType(WebRequest.Create(New Uri(smSalesPartExistsQurey)), HttpWebRequest)
+            objWebReq = CType(WebRequest.Create(New Uri(sURL)), HttpWebRequest)
             Try
                 objWebReq.Method = "GET"
                 objWebReq.KeepAlive = False
@@ -122,12 +122,12 @@ Public Class frmWait
                 objReader.Close()
                 msContentType = DirectCast(objResponse, System.Net.HttpWebResponse).ContentType
 
-            Catch err1 As WebException
+            Catch we As WebException
                 ' Use the server's status description when the error carries a response.
-                If err1.Response IsNot Nothing Then
-                    msErrorMsg = CType(err1.Response, System.Net.HttpWebResponse).StatusDescription
+                If we.Response IsNot Nothing Then
+                    msErrorMsg = CType(we.Response, System.Net.HttpWebResponse).StatusDescription
                 Else
-                    msErrorMsg = err1.Message
+                    msErrorMsg = we.Message
                 End If
             Finally
                 ' Release resources of response object.

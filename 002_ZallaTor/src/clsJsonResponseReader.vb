@@ -776,7 +776,7 @@ Public Class clsJsonResponseReader
             Dim vDownloadInput As New DownloadInputData
             vDownloadInput.surl = vURL
             vDownloadInput.vRegKey = mPrefs.APIKey
-            jsonRC.DownloadTask1(vDownloadInput)
+            jsonRC.DownloadTask(vDownloadInput)
 
             ' A failed download is reported and not cached, so a later call tries again.
             rsErrorMsg = jsonRC.GetErrorMsg()
