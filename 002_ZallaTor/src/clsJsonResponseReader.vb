@@ -8,16 +8,12 @@ Public Class clsJsonResponseReader
 
     Private mPrefs As NOAADatabaseMgr.NOAAPrefs
     Private frmParent As Form
-    Private msContentType As String = ""
-    Private msErrorMsg As String = ""
     ''' <summary>
     ''' Sent as limit= on data and station queries, and used in ReadSeries to size the job's loop
     ''' count.
     ''' </summary>
     Const Limit As Integer = 1000
 
-    Private msContents As String = ""
-    Private mStatusCode As HttpStatusCode = HttpStatusCode.Ambiguous
     Private miResultsCount As Integer
     ''' <summary>
     ''' Set by ReadSeriesAttributes from the dataset's yrsPerQuery, and read by ReadSeries right
@@ -54,20 +50,17 @@ Public Class clsJsonResponseReader
         ' into windows of mYearsPerQuery years, downloads them in one job, then fills missing
         ' steps with NA. vals and ids come back as parallel arrays.
         Dim attributeHT As New Hashtable
-        Dim vResponse As String
         Dim sDataUrl As New List(Of String)
         Dim seriesInfo As New Hashtable
         Dim sStartDate As String
         Dim sEndDate As String
         Dim vDatasetName As String
         Dim vStationId As String
-        Dim vStationName As String
         Dim vDatatypeId As String
         Dim vNumOfObs As Integer
         Dim vFrequency As String
         Dim vDatesToGet As Integer
         Dim vNumOfYears As Integer
-        Dim vMinYearsPerQuery As Integer
         Dim vExtra As Integer
         Dim mySDate As DateTime
         Dim myEDate As DateTime
@@ -75,8 +68,6 @@ Public Class clsJsonResponseReader
         If Not ReadSeriesAttributes(id, attr, errorMsg, seriesInfo) Then
             Return False
         End If
-
-        Dim sServerURL = mPrefs.ServerURL
 
         sStartDate = seriesInfo.Item("start")
         sEndDate = seriesInfo.Item("end")
@@ -255,11 +246,11 @@ Public Class clsJsonResponseReader
         Dim vMissingData As Dictionary(Of String, String)
 
         'sets up a dictionary to interact with
-        Dim myCount As Integer = vData.Count - 1
+        Dim lastIdx As Integer = vData.Count - 1
         ' vData must be non-empty and in ascending date order (every data URL asks for
         ' sortorder=asc). Its first and last keys set the bounds of the grid.
         Dim vStartDate As DateTime = Convert.ToDateTime(vData(0).Key)
-        Dim vEndDate As DateTime = Convert.ToDateTime(vData(myCount).Key)
+        Dim vEndDate As DateTime = Convert.ToDateTime(vData(lastIdx).Key)
 
         vMissingData = New Dictionary(Of String, String)
 
@@ -320,24 +311,21 @@ Public Class clsJsonResponseReader
         Dim vErrorMsg As String = ""
         Dim vContentType As String = ""
         'parses the searchExpression into the different parts
-        Dim vStationId As String = ""
         Dim vLocationId As String = ""
         Dim vDatatypeid As String = ""
         Dim vDatasetid As String = ""
-        Dim vFromTime As String = ""
-        Dim vToTime As String = ""
 
-        Dim myObj As NOAAObjectIdentifier
+        Dim objId As NOAAObjectIdentifier
 
         'Return an error message if there is the appearance of a wildcard in the parts of the search query
-        myObj = ParseObjectId(searchExpression, errorMsg)
+        objId = ParseObjectId(searchExpression, errorMsg)
         'if user does not specify a full series name
-        If myObj Is Nothing Then
+        If objId Is Nothing Then
             Return Nothing
         Else
-            vLocationId = myObj.locationID
-            vDatatypeid = myObj.datatypeID
-            vDatasetid = myObj.datasetID
+            vLocationId = objId.locationID
+            vDatatypeid = objId.datatypeID
+            vDatasetid = objId.datasetID
 
 
         End If
@@ -346,14 +334,14 @@ Public Class clsJsonResponseReader
 
         ' The same yyyyMMdd rule as in ReadSeriesAttributes applies: an empty fromTime makes
         ' Substring throw.
-        Dim sStartDate As DateTime = New DateTime(myObj.fromTime.Substring(0, 4), myObj.fromTime.Substring(4, 2), myObj.fromTime.Substring(6, 2))
+        Dim sStartDate As DateTime = New DateTime(objId.fromTime.Substring(0, 4), objId.fromTime.Substring(4, 2), objId.fromTime.Substring(6, 2))
         Dim sStartStr As String = sStartDate.ToString("yyyy-MM-dd")
         Dim sEndDate As DateTime
         Dim sEndStr As String
 
-        If myObj.toTime.Length > 0 Then
+        If objId.toTime.Length > 0 Then
 
-            sEndDate = New DateTime(myObj.toTime.Substring(0, 4), myObj.toTime.Substring(4, 2), myObj.toTime.Substring(6, 2))
+            sEndDate = New DateTime(objId.toTime.Substring(0, 4), objId.toTime.Substring(4, 2), objId.toTime.Substring(6, 2))
             sEndStr = sEndDate.ToString("yyyy-MM-dd")
         Else
             ' With no end date, the dataset's maxdate closes the range, and the series name below
@@ -392,16 +380,16 @@ Public Class clsJsonResponseReader
                 Dim vSeriesName As String
 
                 'if user has not provided an end date for search, display the max date for the dataset 
-                If myObj.toTime.Length = 0 Then
+                If objId.toTime.Length = 0 Then
                     vMetadata.Add("end", datasetInfo.Item("maxdate"))
 
                     vSeriesName = station.Key & "." & vDatatypeid & "." & vDatasetid & "." &
-                                vLocationId & "." & myObj.fromTime
+                                vLocationId & "." & objId.fromTime
                 Else
                     vMetadata.Add("end", sEndStr)
 
                     vSeriesName = station.Key & "." & vDatatypeid & "." & vDatasetid & "." &
-                       vLocationId & "." & myObj.fromTime & "." & myObj.toTime
+                       vLocationId & "." & objId.fromTime & "." & objId.toTime
                 End If
 
                 ' Only wildcard searches add results; a search without "*" returns an empty table.
@@ -428,30 +416,20 @@ Public Class clsJsonResponseReader
     Function ReadSeriesAttributes(seriesid As String, ByRef attr As Object, ByRef errorMsg As String, Optional ByRef attribHT As Hashtable = Nothing) As Boolean
         Dim vSeriesInfo As New Hashtable
 
-        Dim vResponse = ""
-        Dim vContentType = ""
+        Dim vErrorMsg = ""
 
-        Dim vDatatypeId As String
-        Dim vStationName As String
-        Dim vElevation As Integer
-        Dim vDatasetName As String
-        Dim vDatasetStartDate As String
         Dim vDatasetEndDate As DateTime
         Dim vFrequency As String
-        Dim vEndDate As String
-        Dim vLastUpdate As String
         Dim vNumOfObs As Integer
-        Dim vYrsPerQuery As Integer
-        Dim vDataVal As String = ""
 
-        Dim myObj = ParseObjectId(seriesid, errorMsg)
-        If myObj Is Nothing Then
+        Dim objId = ParseObjectId(seriesid, errorMsg)
+        If objId Is Nothing Then
             Return False
         End If
 
-        Dim vStationInfo As Hashtable = ReadStationInfo(myObj.stationID)
+        Dim vStationInfo As Hashtable = ReadStationInfo(objId.stationID)
 
-        vSeriesInfo.Add("description", myObj.stationID)
+        vSeriesInfo.Add("description", objId.stationID)
 
         If vStationInfo.Count > 0 Then
             vSeriesInfo.Add("station name", vStationInfo.Item("name"))
@@ -460,25 +438,25 @@ Public Class clsJsonResponseReader
             vSeriesInfo.Add("longitude", vStationInfo.Item("longitude"))
             vSeriesInfo.Add("datacoverage", vStationInfo.Item("datacoverage"))
         End If
-        vSeriesInfo.Add("datatype", myObj.datatypeID)
+        vSeriesInfo.Add("datatype", objId.datatypeID)
 
         'Queries Data Set Information based on Dataset ID 
         'called here one time to access current state of dataset and data in dataset
-        Dim vDataSetInfo As Hashtable = ReadDataSetInfo(myObj.datasetID)
+        Dim vDataSetInfo As Hashtable = ReadDataSetInfo(objId.datasetID)
         ' Nothing for a dataset the service does not list, or a list that could not be read.
         If vDataSetInfo Is Nothing Then
-            errorMsg = "Dataset " & myObj.datasetID & " not found"
+            errorMsg = "Dataset " & objId.datasetID & " not found"
             Return False
         End If
 
-        vSeriesInfo.Add("dataset", myObj.datasetID)
+        vSeriesInfo.Add("dataset", objId.datasetID)
         vSeriesInfo.Add("dataset name", vDataSetInfo.Item("name"))
 
         vDatasetEndDate = Convert.ToDateTime(vDataSetInfo.Item("maxdate"))
 
         ' fromTime must hold eight digits in yyyyMMdd form. ParseObjectId leaves it empty when the
         ' name carries no date, and Substring then throws.
-        Dim vStartDate1 As DateTime = New DateTime(myObj.fromTime.Substring(0, 4), myObj.fromTime.Substring(4, 2), myObj.fromTime.Substring(6, 2)) 'format given
+        Dim vStartDate1 As DateTime = New DateTime(objId.fromTime.Substring(0, 4), objId.fromTime.Substring(4, 2), objId.fromTime.Substring(6, 2)) 'format given
         Dim vStartDate2 As String = vStartDate1.ToString("yyyy-MM-dd") 'format needed by web service
         vFrequency = vDataSetInfo.Item("freq")
 
@@ -490,8 +468,8 @@ Public Class clsJsonResponseReader
 
         'if user has provided an end date--set value
         Dim vEndDate2 As DateTime
-        If myObj.toTime.Length > 0 Then
-            vEndDate2 = New DateTime(myObj.toTime.Substring(0, 4), myObj.toTime.Substring(4, 2), myObj.toTime.Substring(6, 2))
+        If objId.toTime.Length > 0 Then
+            vEndDate2 = New DateTime(objId.toTime.Substring(0, 4), objId.toTime.Substring(4, 2), objId.toTime.Substring(6, 2))
             vEndDate1 = vEndDate2.ToString("yyyy-MM-dd") 'format web service
         Else
             'else user has not provided an end date--set values
@@ -500,8 +478,7 @@ Public Class clsJsonResponseReader
         End If
 
         'gets jObject of one data value for series start date that is provided
-        Dim vOnlyStartDataUrl As String = ""
-        Dim initialQuery As String = ""
+        Dim vOnlyStartDataResponse As String = ""
         Dim vSeriesStartUrl As String = mPrefs.ServerURL
         ' With limit=1 this returns the first value in the requested range. Its metadata count is
         ' the total number of values in that range.
@@ -510,17 +487,17 @@ Public Class clsJsonResponseReader
                  "&startdate=" & vStartDate2 & "&enddate=" & vEndDate1 & "&limit=1"
 
         'get start date from dataset (what date to look for in the JObject)
-        vOnlyStartDataUrl = DownloadData(frmParent, vSeriesStartUrl, vContentType, "results for " & vSeriesInfo.Item("description"))
+        vOnlyStartDataResponse = DownloadData(frmParent, vSeriesStartUrl, vErrorMsg, "results for " & vSeriesInfo.Item("description"))
 
         'how many datavalues occurred during the start date provided
         'result count does not equal 0--then data data exists!
-        If vOnlyStartDataUrl.Length > 0 And vOnlyStartDataUrl.Equals("{}") = False Then
+        If vOnlyStartDataResponse.Length > 0 And vOnlyStartDataResponse.Equals("{}") = False Then
             ' 0 would mean you just have start date, no actual data values for start date
-            miResultsCount = GetResultSetCount(vOnlyStartDataUrl)
+            miResultsCount = GetResultSetCount(vOnlyStartDataResponse)
 
             'a data value exists for the start date
             If miResultsCount > 0 Then
-                Dim vStartDate As DateTime = ParseDataResponse(vOnlyStartDataUrl)(0).Key
+                Dim vStartDate As DateTime = ParseDataResponse(vOnlyStartDataResponse)(0).Key
                 vSeriesInfo.Add("start", vStartDate.ToString("yyyy-MM-ddTHH:mm:ss"))
 
                 'get last value in dataset
@@ -530,9 +507,9 @@ Public Class clsJsonResponseReader
                 'if the given end date reflects the start of the last message, then do not need to reassign the date variables
                 'if they are still going to query the data then reassign them
 
-                Dim vOnlyEndUrl As String = ""
+                Dim vOnlyEndResponse As String = ""
                 Dim vEndResponse As String = ""
-                Dim vSeriresEndUrl As String = mPrefs.ServerURL
+                Dim vSeriesEndUrl As String = mPrefs.ServerURL
 
                 'if user time interval is greater than the yrsPerQuery, set new intervals for end urls
                 If vEndDate2.Year - vStartDate1.Year > mYearsPerQuery Then
@@ -540,13 +517,13 @@ Public Class clsJsonResponseReader
                     vEndDate1 = vEndDate2.ToString("yyyy-MM-dd")
 
                 End If
-                vSeriresEndUrl = vSeriresEndUrl & "/data?datasetid=" & vSeriesInfo.Item("dataset") & "&stationid=" &
+                vSeriesEndUrl = vSeriesEndUrl & "/data?datasetid=" & vSeriesInfo.Item("dataset") & "&stationid=" &
                     vSeriesInfo.Item("description") & "&datatypeid=" & vSeriesInfo.Item("datatype") & "&startdate=" _
                      & vStartDate2 & "&enddate=" & vEndDate1 & "&limit=1"
 
-                vOnlyEndUrl = DownloadData(frmParent, vSeriresEndUrl, vContentType, "results for " & vSeriesInfo.Item("description"))
+                vOnlyEndResponse = DownloadData(frmParent, vSeriesEndUrl, vErrorMsg, "results for " & vSeriesInfo.Item("description"))
                 'need the result count to find last result of query
-                miResultsCount = GetResultSetCount(vOnlyEndUrl)
+                miResultsCount = GetResultSetCount(vOnlyEndResponse)
                 ' With no value in those last years, the last value is the last of the whole range.
                 If miResultsCount = 0 Then
                     vStartDate2 = vStartDate1.ToString("yyyy-MM-dd")
@@ -555,14 +532,13 @@ Public Class clsJsonResponseReader
 
                 Dim vLastUpdated As DateTime
                 Dim vEndDateUrl As String = ""
-                Dim mySeriresEndUrl As String = mPrefs.ServerURL
 
-                vEndDateUrl = mySeriresEndUrl & "/data?datasetid=" & vSeriesInfo.Item("dataset") & "&stationid=" &
+                vEndDateUrl = mPrefs.ServerURL & "/data?datasetid=" & vSeriesInfo.Item("dataset") & "&stationid=" &
                      vSeriesInfo.Item("description") & "&datatypeid=" & vSeriesInfo.Item("datatype") & "&startdate=" _
                      & vStartDate2 & "&enddate=" & vEndDate1 & "&limit=1" _
                      & "&offset=" & miResultsCount
 
-                vEndResponse = DownloadData(frmParent, vEndDateUrl, vContentType, "results for " & vSeriesInfo.Item("description"))
+                vEndResponse = DownloadData(frmParent, vEndDateUrl, vErrorMsg, "results for " & vSeriesInfo.Item("description"))
 
                 'get the date of the last value to be put in to end date
                 vLastUpdated = ParseDataResponse(vEndResponse)(0).Key
@@ -679,7 +655,6 @@ Public Class clsJsonResponseReader
         Return datasetInfo(vDataSetId)
     End Function
 
-    '****UPDATES BASEFORM_WEB CLASS VARS TO USE BASEJOB AS BASE JOB****
     Public Function PerformAction(ByRef rJob As IJob)
 
         ' Runs the job in a progress dialog when the main form is shown, otherwise inline. A job
@@ -735,20 +710,20 @@ Public Class clsJsonResponseReader
             Return response
         End If
 
-        Dim jsonRC As New frmWait(vDisplayMessage, vURL, mPrefs.APIKey)
+        Dim frmWait As New frmWait(vDisplayMessage, vURL, mPrefs.APIKey)
         Dim vResult = Windows.Forms.DialogResult.OK
 
-        'get the content from nooa servers. In webform, download the text in the jsonRC.
+        'get the content from nooa servers. In webform, download the text in the frmWait.
         If frmMain.sbDisplayed Then
             If rfrmParent IsNot Nothing Then
-                jsonRC.StartPosition = FormStartPosition.CenterParent
-                vResult = jsonRC.ShowDialog(rfrmParent)
+                frmWait.StartPosition = FormStartPosition.CenterParent
+                vResult = frmWait.ShowDialog(rfrmParent)
             Else
-                jsonRC.StartPosition = FormStartPosition.CenterScreen
-                vResult = jsonRC.ShowDialog()
+                frmWait.StartPosition = FormStartPosition.CenterScreen
+                vResult = frmWait.ShowDialog()
             End If
 
-            vErrorMsg = jsonRC.GetErrorMsg()
+            vErrorMsg = frmWait.GetErrorMsg()
 
             ' On Cancel or No the error text is returned in place of content, and the early return
             ' skips AddFile, so nothing is cached.
@@ -757,33 +732,33 @@ Public Class clsJsonResponseReader
                 rsErrorMsg = vErrorMsg
                 Return vErrorMsg
             ElseIf vResult = Windows.Forms.DialogResult.No Then
-                vErrorMsg = jsonRC.GetErrorMsg()
+                vErrorMsg = frmWait.GetErrorMsg()
                 rsErrorMsg = vErrorMsg
                 Return vErrorMsg
 
             Else
 
 
-                vContentType = jsonRC.GetContentType
+                vContentType = frmWait.GetContentType
                 If vContentType IsNot Nothing Then
                     rsContentType = vContentType
                 End If
 
-                response = jsonRC.GetContent()
+                response = frmWait.GetContent()
             End If
 
         Else
             Dim vDownloadInput As New DownloadInputData
             vDownloadInput.surl = vURL
             vDownloadInput.vRegKey = mPrefs.APIKey
-            jsonRC.DownloadTask(vDownloadInput)
+            frmWait.DownloadTask(vDownloadInput)
 
             ' A failed download is reported and not cached, so a later call tries again.
-            rsErrorMsg = jsonRC.GetErrorMsg()
+            rsErrorMsg = frmWait.GetErrorMsg()
             If rsErrorMsg.Length > 0 Then Return ""
-            response = jsonRC.GetContent()
+            response = frmWait.GetContent()
 
-            vContentType = jsonRC.GetContentType
+            vContentType = frmWait.GetContentType
             rsContentType = vContentType
         End If
         ' Everything that reaches this point is cached; later calls with the same URL never
@@ -816,7 +791,6 @@ Public Class clsJsonResponseReader
                 If results IsNot Nothing Then
                     If TypeOf (results) Is JArray Then
                         Dim resultsArray As JArray = results
-                        Dim vCount As Integer = results.Count
 
                         'loop through and get all the results
                         For Each resultObject As JObject In resultsArray
@@ -833,8 +807,7 @@ Public Class clsJsonResponseReader
                     End If
                 End If
             End If
-        Catch exx As Exception
-            Dim vMsg = exx.Message
+        Catch ex As Exception
         End Try
 
         Return vResults
@@ -853,7 +826,6 @@ Public Class clsJsonResponseReader
             Dim results As JToken = JObject.Parse(vResponse)("results")
             If results IsNot Nothing Then
                 If TypeOf (results) Is JArray Then
-                    Dim myCount = results.Count
                     'loop through and get all the results
 
                     Dim resultsArray As JArray = results
@@ -926,8 +898,7 @@ Public Class clsJsonResponseReader
 
                 End If
             End If
-        Catch exx As Exception
-            Dim vMsg = exx.Message
+        Catch ex As Exception
         End Try
 
         Return vResults
@@ -941,7 +912,6 @@ Public Class clsJsonResponseReader
         Dim results As JToken = JObject.Parse(vResponse)("results")
         If results IsNot Nothing Then
             If TypeOf (results) Is JArray Then
-                Dim myCount = results.Count
                 'loop through and get all the results
 
                 Dim resultsArray As JArray = results
@@ -1037,8 +1007,7 @@ Public Class clsJsonResponseReader
                     Next
                 End If
             End If
-        Catch exx As Exception
-            Dim vMsg = exx.Message
+        Catch ex As Exception
         End Try
 
         Return vUniqueResults
@@ -1101,38 +1070,38 @@ Public Class clsJsonResponseReader
 
         For i As Integer = 1 To vParts.Count - 1
             ' The loop starts at 1, so only the first segment, the station, may contain "*".
-            If vParts(i).Contains("*") Then
+            If vParts(i).Contains(WILDCARD) Then
                 errorMsg = "Wild card * Is Not allowed For: " & vParts(i)
                 Return Nothing
             End If
         Next
 
-        Dim p1 = New System.Text.RegularExpressions.Regex("[a-zA-Z\*]*:[a-zA-Z0-9\*]*")
-        Dim locMatch As System.Text.RegularExpressions.Match = p1.Match(vObjectId)
+        Dim stationPattern = New Regex("[a-zA-Z\*]*:[a-zA-Z0-9\*]*")
+        Dim stationMatch As Match = stationPattern.Match(vObjectId)
         ' this part is required
-        If locMatch.Success Then
-            stationId = locMatch.Value
+        If stationMatch.Success Then
+            stationId = stationMatch.Value
         Else
             errorMsg = "Valid Station Id is required."
             Return Nothing
         End If
 
-        Dim p2 = New System.Text.RegularExpressions.Regex("\b(fips|FIPS|city|ZIP|zip|huc|HUC|clim|CLIM|CITY):[a-zA-Z0-9]*")
-        Dim locMatch2 As System.Text.RegularExpressions.Match = p2.Match(vObjectId)
+        Dim locationPattern = New Regex("\b(fips|FIPS|city|ZIP|zip|huc|HUC|clim|CLIM|CITY):[a-zA-Z0-9]*")
+        Dim locationMatch As Match = locationPattern.Match(vObjectId)
         ' this part is optional
-        If locMatch2.Success Then
-            locationId = locMatch2.Value
+        If locationMatch.Success Then
+            locationId = locationMatch.Value
         End If
         ' A wildcard station needs a location part to narrow the station query.
-        If (vParts(0).Contains("*")) AndAlso locationId.Length = 0 Then
+        If (vParts(0).Contains(WILDCARD)) AndAlso locationId.Length = 0 Then
             errorMsg = "When wildcard (*) is used for Station Id then a Location Id is required (i.e. noaa::ghcnd:ca001206197.snow.gsom.fips:02.20090101)"
             Return Nothing
         End If
 
         ' Worked example: in GHCND:ABC123.PRCP.GHCND.20140101.20141231 the matches are ".PRCP.",
         ' "GHCND." and a lone ".", so datatype is PRCP and dataset is GHCND.
-        Dim p3 = New System.Text.RegularExpressions.Regex("\.[a-zA-Z]*-[a-zA-Z]*-[a-zA-Z]*|\.[a-zA-Z]*\.|[a-zA-Z_]*\.")
-        Dim dtypeMatch As System.Text.RegularExpressions.Match = p3.Match(vObjectId)
+        Dim typePattern = New Regex("\.[a-zA-Z]*-[a-zA-Z]*-[a-zA-Z]*|\.[a-zA-Z]*\.|[a-zA-Z_]*\.")
+        Dim dtypeMatch As Match = typePattern.Match(vObjectId)
 
 
         ' this part is required
@@ -1158,20 +1127,20 @@ Public Class clsJsonResponseReader
 
         ' The first eight-digit group with a dot on both sides is the start date. The group at the
         ' very end of the name is the end date.
-        Dim ptime1 = New System.Text.RegularExpressions.Regex("\.[0-9]{8}\.")
-        Dim timeMatch1 As System.Text.RegularExpressions.Match = ptime1.Match(vObjectId)
+        Dim startPattern = New Regex("\.[0-9]{8}\.")
+        Dim startMatch As Match = startPattern.Match(vObjectId)
         ' this part is optional
         Dim vStartDate = ""
-        If timeMatch1.Success Then
-            vStartDate = timeMatch1.Value.Replace(".", "")
+        If startMatch.Success Then
+            vStartDate = startMatch.Value.Replace(".", "")
         End If
 
-        Dim ptime2 = New System.Text.RegularExpressions.Regex("[0-9]{8}$")
-        Dim timeMatch2 As System.Text.RegularExpressions.Match = ptime2.Match(vObjectId)
+        Dim endPattern = New Regex("[0-9]{8}$")
+        Dim endMatch As Match = endPattern.Match(vObjectId)
         ' this part is optional
         Dim vEndDate = ""
-        If timeMatch2.Success Then
-            vEndDate = timeMatch2.Value
+        If endMatch.Success Then
+            vEndDate = endMatch.Value
         End If
 
         If vStartDate.Length > 0 AndAlso (vEndDate.Length > 0) Then
