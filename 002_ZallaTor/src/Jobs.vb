@@ -5,15 +5,11 @@ Public Class jobDownloadLocationData
     Inherits BaseJob
     Private msContentType As String = ""
 
-    Private mThrd As Thread ' Sending thread
     Private msContents As String = ""
-    Private mStatusCode As HttpStatusCode = HttpStatusCode.MultipleChoices
     Private mColl As New Hashtable
     Private mObj = New Object
     Private miWorkUnits As Integer = 1
     Private mbDownloadTaskStarted As Boolean = False
-    Private _p3 As String
-    Private _p4 As String
     Private murlList As List(Of String)
     Private mRegistrationKey As String
     Private parser As clsJsonResponseReader
@@ -43,21 +39,14 @@ Public Class jobDownloadLocationData
 
     Public Overrides Sub DownloadTask(ByVal data As Object)
 
-        Dim intWorkUnit As Integer = 0
-
         SyncLock mObj
             mbDownloadTaskStarted = True
         End SyncLock
 
-        Dim urlCounter As Integer = 0
         'Loop through the url's
-        Dim urlCount As Integer = murlList.Count
 
 
         For Each url As String In murlList
-
-            urlCounter += 1
-            intWorkUnit += 1
 
 
             RaiseUpdateProgress()
@@ -87,13 +76,7 @@ Public Class jobDownloadLocationData
                     ' process-wide, so it also changes every other connection the program opens.
                     ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                     Try
-                        Dim uri As New Uri(url)
-
-                        Dim instr1 As Integer = InStr(url, "?") 'First one satisfying the crtieria
-                        Dim jsonPos As Integer = InStr(url, "format=json", CompareMethod.Text) 'First one satisfying the crtieria
-
                         Dim wReq As WebRequest = WebRequest.Create(url)
-                        Dim regkey As String = mRegistrationKey
                         wReq.ContentType = "application/x-www-form-urlencoded"
                         wReq.Method = "GET"
                         ' The registration key travels in a "token" request header, not in the
@@ -191,9 +174,7 @@ Public Class jobDownloadStationDataTypes
     Inherits BaseJob
     Private msContentType As String = ""
 
-    Private mThrd As Thread ' Sending thread
     Private msContents As String = ""
-    Private mStatusCode As HttpStatusCode = HttpStatusCode.MultipleChoices
     Private mColl As New Hashtable
     Dim mPrefs As NOAADatabaseMgr.NOAAPrefs
     ''' <summary>
@@ -210,7 +191,6 @@ Public Class jobDownloadStationDataTypes
 
     Private mLocationIds As List(Of String)
     Private mRegistrationKey As String
-    Private stationsHT As New Hashtable
     Public Sub New(ByRef rColl As Hashtable, ByVal workUnits As Integer,
                    ByVal vsJobTitle As String,
                    ByVal vsCategory As String,
@@ -275,13 +255,7 @@ Public Class jobDownloadStationDataTypes
                 Dim wReply As WebResponse = Nothing
                 ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                 Try
-                    Dim uri As New Uri(curUrl)
-
-                    Dim instr1 As Integer = InStr(curUrl, "?") 'First one satisfying the crtieria
-                    Dim jsonPos As Integer = InStr(curUrl, "format=json", CompareMethod.Text) 'First one satisfying the crtieria
-
                     Dim wReq As WebRequest = WebRequest.Create(curUrl)
-                    Dim regkey As String = mRegistrationKey
                     wReq.ContentType = "application/x-www-form-urlencoded"
                     wReq.Method = "GET"
                     wReq.Headers("token") = mRegistrationKey
@@ -317,17 +291,13 @@ Public Class jobDownloadStationDataTypes
 
                     clsDownloadCache.AddFile(curUrl, msContents, msContentType)
 
-                    Dim stationName As String = ""
                     Dim content As String = msContents
-                    Dim stationId As String = curStationId
-                    Dim dataTypes As Object = stationsHT(stationId)
-                    Dim kv As KeyValuePair(Of String, String) = New KeyValuePair(Of String, String)(stationId, dataTypes)
 
                     ' An empty body or the empty JSON document {} means no datatypes for this
                     ' location, so it is not parsed.
                     If content.Length > 0 And content.Equals("{}") = False Then 'Not the empty json doc: {}
-                        Dim hlocationdatatypeHTde As Hashtable = parser.ParseResultsArrayResponse(content, Nothing)
-                        For Each dret As DictionaryEntry In hlocationdatatypeHTde
+                        Dim locationDataTypesHT As Hashtable = parser.ParseResultsArrayResponse(content, Nothing)
+                        For Each dret As DictionaryEntry In locationDataTypesHT
                             Dim coreDataId As String = dret.Key
                             Dim coreDataName As String = dret.Value
                             Dim dti As New dataTypeInfo
@@ -387,9 +357,7 @@ Public Class jobDownloadStationData
     Inherits BaseJob
     Private msContentType As String = ""
 
-    Private mThrd As Thread ' Sending thread
     Private msContents As String = ""
-    Private mStatusCode As HttpStatusCode = HttpStatusCode.MultipleChoices
     Private mColl As New Collection
     Private mObj = New Object
     Private miWorkUnits As Integer = 1
@@ -405,7 +373,6 @@ Public Class jobDownloadStationData
     ''' </summary>
     Const Limit As Integer = 1000
     Dim datasetId As String
-    Private stationsHT As New Hashtable
     Public Sub New(ByRef rColl As Collection,
                    ByVal workUnits As Integer,
                    ByVal vsJobTitle As String,
@@ -492,32 +459,26 @@ Public Class jobDownloadStationData
                 ' Cleared so that a failed request does not reuse the previous url's body.
                 msContents = ""
 
-                Dim content2IsFromCache As Boolean = False
+                Dim contentIsFromCache As Boolean = False
                 If clsDownloadCache.GetContent(vUrl, sContent) Then
                     If sContentType IsNot Nothing Then
                         sContentType = clsDownloadCache.GetContentType(url)
                         If Not tHT.Contains(url) Then
                             tHT.Add(url, sContent)
                             msContents = sContent
-                            content2IsFromCache = True
+                            contentIsFromCache = True
                         End If
                     End If
                 End If
 
-                If content2IsFromCache = False Then
+                If contentIsFromCache = False Then
 
                     Try
 
                         Dim wReply As WebResponse = Nothing
                         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
                         Try
-                            Dim uri As New Uri(url)
-
-                            Dim instr1 As Integer = InStr(url, "?") 'First one satisfying the crtieria
-                            Dim jsonPos As Integer = InStr(url, "format=json", CompareMethod.Text) 'First one satisfying the crtieria
-
                             Dim wReq As WebRequest = WebRequest.Create(url)
-                            Dim regkey As String = mRegistrationKey
                             wReq.ContentType = "application/x-www-form-urlencoded"
                             wReq.Method = "GET"
                             wReq.Headers("token") = mRegistrationKey
@@ -584,9 +545,9 @@ Public Class jobDownloadStationData
                 ' The parsed value is taken as the total result count and turned into a page count
                 ' by rounding up: 2500 results with Limit 1000 give 2500 \ 1000 = 2, plus one for
                 ' the remainder of 500, so 3 pages.
-                Dim _pageCount As Integer = parser.GetResultSetCount(msContents)
-                pageCount = _pageCount \ Limit
-                If _pageCount Mod Limit > 0 Then pageCount += 1
+                Dim resultCount As Integer = parser.GetResultSetCount(msContents)
+                pageCount = resultCount \ Limit
+                If resultCount Mod Limit > 0 Then pageCount += 1
                 If pageCount > resultSet_offset Then
                     counter += Limit
                     url = sUrl & "&offset=" & counter
@@ -717,7 +678,7 @@ Public Class jobDownloadStationData
     ''' <summary>
     ''' Works like GetDataTypeIdFromUrl but returns only the first value, or "" when there is none.
     ''' </summary>
-    Public Function GetDataTypeIdFromUrl2(ByVal vUrl As String) As String
+    Public Function GetFirstDataTypeIdFromUrl(ByVal vUrl As String) As String
         If vUrl.Contains("?") Then
             vUrl = vUrl.Substring(vUrl.IndexOf("?") + 1)
         End If
