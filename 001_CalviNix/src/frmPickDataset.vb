@@ -165,7 +165,6 @@ Public Class frmPickDataset
         If mds.Tables.Count = 0 Then Return
         Dim cbstate As CheckState = TimeSeriesOnlyCB.CheckState
         Dim rowFilter As String = ""
-        Dim rowFilter2 As String = ""
         If cbstate = CheckState.Checked Then
             If FilterTB.TextLength > 0 Then
                 Dim dv As New DataView(mds.Tables(0))
@@ -175,8 +174,8 @@ Public Class frmPickDataset
                 DataSetsGridView.DataSource = dv
             Else
                 Dim dv As New DataView(mds.Tables(0))
-                rowFilter2 = String.Format("DataSetPath like '%{0}%'", "timeseries")
-                dv.RowFilter = rowFilter2
+                rowFilter = String.Format("DataSetPath like '%{0}%'", "timeseries")
+                dv.RowFilter = rowFilter
                 DataSetsGridView.DataSource = dv
             End If
         Else

@@ -6,7 +6,6 @@ Public Class frmPickRequiredValues
     Dim mfrmParent As frmMain
     Public mPrefs As CensusPrefs
     Public mdsInfo As jsonResponseReader.datasetObject
-    Dim parser As jsonResponseReader
     Dim mRequiredList As List(Of String)
     Public mfilterOptionsDlgsHT As Hashtable
     Dim mrequiredItemsInfo As New Hashtable
@@ -15,7 +14,6 @@ Public Class frmPickRequiredValues
     Public mSelectedVariables As Hashtable
     Dim mgeolist As New List(Of String)
     Dim mGeoInfoHT As Hashtable
-    Dim mRequiredInfoHT As New Hashtable
     Public mGeoQueryStr As String
     Dim mfilterGeoDlgsHT As New Hashtable
     Dim mPreReqIdx As Integer
@@ -26,7 +24,7 @@ Public Class frmPickRequiredValues
     Dim mselectedOptionsList As New List(Of String)
     Dim mMaxFilters As Integer = 20
     Dim mRequiredSelections As Hashtable
-    Dim mqueryOaramsList As New List(Of String)
+    Dim mqueryParamsList As New List(Of String)
     ''' <summary>
     ''' This step's selection when it last went Next.
     ''' </summary>
@@ -61,7 +59,7 @@ Public Class frmPickRequiredValues
         mrequiredItemsInfo = requiredItemsInfo
     End Sub
 
-    Private Sub frmPickRequiredParameters_HandleDestroyed(sender As Object, e As EventArgs) Handles Me.HandleDestroyed
+    Private Sub frmPickRequiredValues_HandleDestroyed(sender As Object, e As EventArgs) Handles Me.HandleDestroyed
         ' Closing the window reports Cancel to a ShowDialog caller.
         Me.DialogResult = DialogResult.Cancel
     End Sub
@@ -104,7 +102,7 @@ Public Class frmPickRequiredValues
                         IsFirst = False
                     Next
                     fullqueryStr = qstr & inq
-                    mqueryOaramsList.Add(fullqueryStr)
+                    mqueryParamsList.Add(fullqueryStr)
                 End If
             Next
         End If
@@ -180,17 +178,17 @@ Public Class frmPickRequiredValues
         Dim rtnMsg As String = ""
 
         Dim queryStrList As New List(Of String)
-        Dim withQurystr As String = ""
+        Dim withQueryStr As String = ""
 
         ' One request per geography hierarchy. With none, a single request uses mForPredicate.
-        If mqueryOaramsList.Count > 0 Then
-            For Each str As String In mqueryOaramsList
-                withQurystr = accessURL & str & stimeQry & "&key=" & mPrefs.APIKey
-                queryStrList.Add(withQurystr)
+        If mqueryParamsList.Count > 0 Then
+            For Each str As String In mqueryParamsList
+                withQueryStr = accessURL & str & stimeQry & "&key=" & mPrefs.APIKey
+                queryStrList.Add(withQueryStr)
             Next
         Else
-            withQurystr = accessURL & mForPredicate & stimeQry & "&key=" & mPrefs.APIKey
-            queryStrList.Add(withQurystr)
+            withQueryStr = accessURL & mForPredicate & stimeQry & "&key=" & mPrefs.APIKey
+            queryStrList.Add(withQueryStr)
         End If
 
 
@@ -213,7 +211,6 @@ Public Class frmPickRequiredValues
                 requiredDataAr = mPrefs.parser.ParseJSONDataToArray(rtnMsg)
 
                 Dim rowCount As Integer = requiredDataAr.GetUpperBound(0)
-                Dim colCount As Integer = requiredDataAr.GetLowerBound(1)
                 For rowPos As Integer = 0 To rowCount
                     Dim ReqDataStr As New List(Of String)
                     Dim filterFieldname As String = requiredDataAr(rowPos, 0)
@@ -405,18 +402,18 @@ Public Class frmPickRequiredValues
         Dim total As Integer = RequiredOptionsCLB.Items.Count
         SelectionsLabel.Text = checked & "/" & total & " selected."
 
-        Dim x = GetCurrentFilterDescription()
+        Dim filterDescr = GetCurrentFilterDescription()
         ' "*" means Select All is ticked. An empty string means nothing is ticked.
-        If x.GetNegDescr.Equals("*") Or x.GetPosDescr.Equals("*") Then
+        If filterDescr.GetNegDescr.Equals("*") Or filterDescr.GetPosDescr.Equals("*") Then
             SelectedItemsText.Text = mOption.ToUpper() & " filters: All"
-        ElseIf x.GetPosDescr.Equals("") Then
+        ElseIf filterDescr.GetPosDescr.Equals("") Then
             SelectedItemsText.Text = mOption.ToUpper() & " filters: None"
         Else
-            Dim posFilterStr As String = mOption.ToUpper() & " filters: " & x.GetPosDescr
-            Dim negFilterStr As String = mOption.ToUpper() & " filters: All except " & x.GetNegDescr
+            Dim posFilterStr As String = mOption.ToUpper() & " filters: " & filterDescr.GetPosDescr
+            Dim negFilterStr As String = mOption.ToUpper() & " filters: All except " & filterDescr.GetNegDescr
             ' The shorter wording is shown. With 30 values and 28 ticked, "All except" and the 2
             ' unticked names wins over 28 names.
-            If posFilterStr.Length > negFilterStr.Length AndAlso x.GetNegDescr.Length > 0 Then
+            If posFilterStr.Length > negFilterStr.Length AndAlso filterDescr.GetNegDescr.Length > 0 Then
                 SelectedItemsText.Text = negFilterStr
             Else
                 SelectedItemsText.Text = posFilterStr

@@ -8,7 +8,6 @@ Public Class frmWait
     Public mbCancelled As Boolean
 
     Private msMsg As String = ""
-    Private msURL As String = ""
     Private msErrorMsg As String = ""
     Private msContentType As String = ""
     Private mThrd As Thread

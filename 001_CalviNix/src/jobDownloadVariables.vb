@@ -9,21 +9,13 @@ Public Class jobDownloadVariables
     Inherits BaseJob
 
     Private msContentType As String = ""
-    Private mThrd As System.Threading.Thread
     Private msContents As String = ""
-    Private mStatusCode As HttpStatusCode = HttpStatusCode.Ambiguous
     Private mColl As Hashtable = New Hashtable
     Private mObj As Object = New Object()
     Private miWorkUnits As Integer = 1
     Private mbDownloadTaskStarted As Boolean = False
 
-    Private __dbKey As String
-
-    Private __censusKey As String
-
     Private parser As jsonResponseReader
-
-    Private Const Limit As Integer = 1000
 
     Public mPrefs As CensusDatabaseMgr.CensusPrefs
     Private mdsInfo As jsonResponseReader.datasetObject
@@ -87,16 +79,14 @@ Public Class jobDownloadVariables
                     Exit Sub
                 End If
 
-                Dim theResponseString As Stream = theResponse.GetResponseStream()
-                Dim sr As StreamReader = New StreamReader(theResponseString)
+                Dim theResponseStream As Stream = theResponse.GetResponseStream()
+                Dim sr As StreamReader = New StreamReader(theResponseStream)
                 Dim ls_contents As String = sr.ReadToEnd()
                 msContents = ls_contents
 
                 sr.Close()
 
                 msContentType = CType(theResponse, HttpWebResponse).ContentType
-
-                Dim hThing As New Hashtable(StringComparer.InvariantCultureIgnoreCase)
 
                 ' An empty body or "{}" adds nothing and is not treated as an error.
                 If ls_contents.Length > 0 And Not ls_contents.Equals("{}") Then

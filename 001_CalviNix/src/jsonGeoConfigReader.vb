@@ -37,29 +37,28 @@ Public Module jsonGeoConfigReader
                     Dim tok As JToken = jobj.Item("dsNameContains")
 
                     If tok IsNot Nothing Then
-                        Dim geos As String = tok.ToString()
-                        dsObj.dsPath = geos
+                        dsObj.dsPath = tok.ToString()
                     End If
 
-                    Dim canGeo As JToken = jobj.Item("GeoInfo")
+                    Dim geoInfoToken As JToken = jobj.Item("GeoInfo")
 
-                    If canGeo IsNot Nothing Then
+                    If geoInfoToken IsNot Nothing Then
 
                         Dim geoHT As New Hashtable
                         ' Only the first element of GeoInfo is read.
-                        Dim geoInfo = CType(canGeo(0), JObject)
+                        Dim geoInfo = CType(geoInfoToken(0), JObject)
 
                         ' An absent key converts to Nothing, so it is left out of geoHT.
-                        Dim dev As String = geoInfo.Item("Default")
+                        Dim defaultGeo As String = geoInfo.Item("Default")
 
-                        If dev IsNot Nothing Then
-                            geoHT.Add("Default", dev)
+                        If defaultGeo IsNot Nothing Then
+                            geoHT.Add("Default", defaultGeo)
                         End If
 
-                        Dim alls As String = geoInfo.Item("All")
+                        Dim allGeo As String = geoInfo.Item("All")
 
-                        If alls IsNot Nothing Then
-                            geoHT.Add("All", alls)
+                        If allGeo IsNot Nothing Then
+                            geoHT.Add("All", allGeo)
                         End If
 
                         Dim urls As String = geoInfo.Item("UseURL")
@@ -74,8 +73,6 @@ Public Module jsonGeoConfigReader
 
                         If specific IsNot Nothing Then
                             If specific.Count > 0 Then
-                                Dim specificList As New List(Of geoSpecificAttributes)
-
                                 For n As Integer = 0 To specific.Count - 1
 
                                     Dim geoSpec As New geoSpecificAttributes

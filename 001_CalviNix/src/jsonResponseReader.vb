@@ -390,7 +390,6 @@ Public Class jsonResponseReader
                         ' .../2011/pep/charage becomes charage. This short name is the key
                         ' FindDataset looks up by.
                         Dim startpos As Integer = urlid.LastIndexOf("/")
-                        Dim length As Integer = urlid.Length
                         dataset.identifier = urlid.Substring(startpos + 1)
                     End If
                 End If
@@ -739,10 +738,7 @@ Public Class jsonResponseReader
             Dim variableValues As New List(Of String)
             Dim variableTimeperiods As New List(Of String)
             Dim vCol = datastrings.GetUpperBound(0)
-            Dim lowerRowBound As Integer = datastrings.GetLowerBound(0)
-            Dim lowerColBound As Integer = datastrings.GetLowerBound(1)
             Dim hCol = datastrings.GetUpperBound(1)
-            Dim rowArray As List(Of KeyValuePair(Of String, String)) = New List(Of KeyValuePair(Of String, String))
 
             ' Row 0 of each field is its header name. The field whose header matches the variable
             ' supplies the values, and the time field supplies the periods.
@@ -812,7 +808,6 @@ Public Class jsonResponseReader
         If vResponse.Length > 0 And vResponse.Equals("") = False Then
             Dim datastrings As String(,) = ParseJSONDataToArray(vResponse)
             Dim vCol = datastrings.GetUpperBound(0)
-            Dim lowerColBound As Integer = datastrings.GetLowerBound(1)
             Dim hCol = datastrings.GetUpperBound(1)
 
             ' Record 0 is the header row, so records start at 1.
@@ -980,7 +975,6 @@ Public Class jsonResponseReader
         Dim vURL = datasetURL + "/variables/" + varName + ".json" + "?key=" + mPrefs.APIKey
         Dim jsonDoc As String = ""
 
-        Dim isTimeseries As Boolean = datasetURL.Contains("timeseries")
         Dim sContentType As String = ""
         Dim errorMsg As String = ""
         Dim msgTitle = "Attributes for " + varName
@@ -1298,7 +1292,6 @@ Public Class jsonResponseReader
         ' clauses.
         For Each de As DictionaryEntry In geonames
             Dim geolevel As fipObject = CType(de.Value, fipObject)
-            Dim testgeo = geolevel.name.ToUpper
             If paramName.ToUpper.Equals(geolevel.name.ToUpper) OrElse paramName.Equals(geolevel.name) Then
                 Return True
             End If
