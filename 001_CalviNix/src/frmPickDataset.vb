@@ -54,8 +54,8 @@ Public Class frmPickDataset
         Dim url As String = mPrefs.ServerURL & "/data.json?key=" & mPrefs.APIKey
         Dim jsonReply As String = ""
         Dim errorMessage As String = ""
-        Dim statusMessage As String = ""
-        jsonReply = parser.DownloadData(Me, url, errorMessage, "DataSets", statusMessage)
+        Dim contentType As String = ""
+        jsonReply = parser.DownloadData(Me, url, errorMessage, "DataSets", contentType)
 
         ' DownloadData reports cancellation through this exact reply text, not through
         ' errorMessage.
@@ -81,8 +81,6 @@ Public Class frmPickDataset
             Dim en As IDictionaryEnumerator = datasetsHT.GetEnumerator()
             While en.MoveNext()
                 Dim entry As DictionaryEntry = en.Current
-                Dim id As String
-                id = entry.Key
                 Dim dso As jsonResponseReader.datasetObject
                 dso = entry.Value
 

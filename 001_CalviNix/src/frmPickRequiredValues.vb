@@ -173,9 +173,9 @@ Public Class frmPickRequiredValues
             stimeQry = "&time=" & "from+2010+to+" & Date.Today.Year
         End If
 
-        Dim responseStr As String = ""
-        Dim source = ""
-        Dim rtnMsg As String = ""
+        Dim errorMsg As String = ""
+        Dim contentType = ""
+        Dim response As String = ""
 
         Dim queryStrList As New List(Of String)
         Dim withQueryStr As String = ""
@@ -193,22 +193,22 @@ Public Class frmPickRequiredValues
 
 
         For Each str As String In queryStrList
-            rtnMsg = mPrefs.parser.DownloadData(Me, str, responseStr, "Required Variables", source)
+            response = mPrefs.parser.DownloadData(Me, str, errorMsg, "Required Variables", contentType)
 
             ' On cancel or an error, the table built so far is returned, which may be empty. The
             ' caller then shows no values.
-            If rtnMsg.Equals("User cancelled") Then
+            If response.Equals("User cancelled") Then
                 Return requiredDataHT
             End If
 
-            ' A non-empty responseStr is taken as an error report from the download.
-            If responseStr.Length > 0 Then
+            ' A non-empty errorMsg reports a failed download.
+            If errorMsg.Length > 0 Then
                 MsgBox(mdsInfo.accessURl & " " & "returned an error.", MsgBoxStyle.Critical, "Census Database Error")
                 Return requiredDataHT
             End If
 
-            If rtnMsg.Length > 0 And Not (rtnMsg.Equals("")) Then
-                requiredDataAr = mPrefs.parser.ParseJSONDataToArray(rtnMsg)
+            If response.Length > 0 And Not (response.Equals("")) Then
+                requiredDataAr = mPrefs.parser.ParseJSONDataToArray(response)
 
                 Dim rowCount As Integer = requiredDataAr.GetUpperBound(0)
                 For rowPos As Integer = 0 To rowCount
