@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Threading
 Imports System.Net
 Public Class jobDownloadLocationData
     Inherits BaseJob

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net
 Imports System.Runtime.InteropServices
 Imports Newtonsoft.Json.Linq
 Imports System.Text.RegularExpressions
